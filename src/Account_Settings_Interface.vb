@@ -29,9 +29,9 @@ Module Account_Settings_Interface
             Else
                 ' A missing "NIRA" property counts as False. The write to settings may fail, but
                 ' the fixed ID is returned regardless.
-                If CBool(If(FindPropertyValue(wbDocmo, "Settings", "NIRA"), False)) Then
+                If CBool(If(FindPropertyValue(wbEvrinix, "Settings", "NIRA"), False)) Then
                     Try
-                        Docmo_Control_Panel.MySettings.Default.Account_ID = "Harborview Mutual Trust"
+                        Evrinix_Control_Panel.MySettings.Default.Account_ID = "Harborview Mutual Trust"
                     Catch ex As Exception
                         'Settings file doesn't exist
                     End Try
@@ -40,7 +40,7 @@ Module Account_Settings_Interface
                 Else
                     Dim Account_ID As String = Nothing
                     Try
-                        Account_ID = Docmo_Control_Panel.MySettings.Default.Account_ID
+                        Account_ID = Evrinix_Control_Panel.MySettings.Default.Account_ID
                     Catch ex As Exception
                         ' Returns Nothing whichever button is pressed.
                         MsgBox(Prompt:="Account settings are not accessible. Please confirm that Docmo Control Panel is installed.", Buttons:=MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + MsgBoxStyle.Question, Title:="Docmo Authentication")
@@ -70,7 +70,7 @@ Module Account_Settings_Interface
             Dim Account_ID As String = Nothing
             Dim errorMessage As MsgBoxResult
             Try
-                Account_ID = Docmo_Control_Panel.MySettings.Default.Account_ID
+                Account_ID = Evrinix_Control_Panel.MySettings.Default.Account_ID
             Catch ex As Exception
                 ' The button pressed is kept in errorMessage for the Select below.
                 errorMessage = MsgBox(Prompt:="Account settings are not accessible. Please confirm that Docmo Control Panel is installed." & vbCr & vbCr & "Press OK to continue with the Free Trial license (limited Actions and features).  Cancel to abort.", Buttons:=MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + MsgBoxStyle.Question, Title:="Docmo Authentication")
@@ -87,9 +87,9 @@ Module Account_Settings_Interface
                     Return Nothing
 
                 Case errorMessage = MsgBoxResult.Ok
-                    Docmo_Control_Panel.MySettings.Default.Account_ID = "Docmo Free Trial"
-                    Docmo_Control_Panel.MySettings.Default.License_Free = True
-                    Docmo_Control_Panel.MySettings.Default.License_Paid = False
+                    Evrinix_Control_Panel.MySettings.Default.Account_ID = "Docmo Free Trial"
+                    Evrinix_Control_Panel.MySettings.Default.License_Free = True
+                    Evrinix_Control_Panel.MySettings.Default.License_Paid = False
                     Return "Docmo Free Trial"
 
                 Case Else

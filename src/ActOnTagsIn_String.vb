@@ -10,7 +10,7 @@ Module ActOnTagsIn_String
         Dim BrokenPairs As Integer = S.Split("<").Count
         If TagPairs <> BrokenPairs Then Throw New Exception("Invalid use of Tag angle brackets in string: " & vbCr & S)
 
-        S = S.Replace("<root>", GetLocalPath(wbDocmo.Path))
+        S = S.Replace("<root>", GetLocalPath(wbEvrinix.Path))
 
         Dim TagMC As MatchCollection = Regex.Matches(S, "<.*?>", RegexOptions.IgnoreCase)
 

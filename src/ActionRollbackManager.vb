@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports Docmo_Shared
+Imports Evrinix_Shared
 
 ''' <summary> NotifyPropertyChanged Implementation.</summary>
 Public Class ActionRollbackManager

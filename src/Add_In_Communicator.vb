@@ -1,7 +1,7 @@
 Imports System.Deployment
 Imports Microsoft.Office.Tools
 Imports Microsoft.Win32
-Imports Docmo_Shared.Docmo_Shared
+Imports Evrinix_Shared
 
 #Region "EXPOSED WINDOW: "
 ''' <summary>
@@ -46,8 +46,8 @@ Public Class AddInUtilities
         End Try
     End Sub
     Public Sub AddLog(Subject As String, Note As String) Implements IAddInUtilities.AddLog
-        ' Calls made while wbDocmo is Nothing are dropped without error.
-        If Not wbDocmo Is Nothing Then Global_Functions.AddLog(Subject, Note, False)
+        ' Calls made while wbEvrinix is Nothing are dropped without error.
+        If Not wbEvrinix Is Nothing Then Global_Functions.AddLog(Subject, Note, False)
     End Sub
     Public Sub CustomRibbonGroup_Hide() Implements IAddInUtilities.CustomRibbonGroup_Hide
         With Globals.Ribbons.rbn_Main

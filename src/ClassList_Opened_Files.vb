@@ -19,7 +19,7 @@ Public Class Opened_Files
 
         For Each File As Microsoft.Office.Interop.Excel.Workbook In Globals.ThisAddIn.Application.Workbooks
             ' Reference comparison leaves the add-in's own workbook out of the list.
-            If File Is wbDocmo Then
+            If File Is wbEvrinix Then
                 'Do not add a record for Docmo    
             Else
                 List.Add(New Opened_File(File))

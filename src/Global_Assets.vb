@@ -102,7 +102,7 @@ Module Global_Assets
 
     Public Property AuthToken As String = Nothing
     Public Property AuthID As Integer
-    Public Property AuthLicense As Account_Settings_Interface.EvrinixLicense
+    Public Property AuthLicense As Account_Settings_Interface.DocmoLicense
 #End Region
 
 #Region "Development Mode - " '==========================================================

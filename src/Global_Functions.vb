@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports System.Windows.Input
 Imports System.Net.Security
-Imports Docmo_Shared
+Imports Evrinix_Shared
 Imports Microsoft.Win32
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Security
@@ -62,11 +62,11 @@ Module Global_Functions
     End Sub
     Public Function Is_Workbook_a_DocmoWorkbook(WB As Excel.Workbook) As Boolean
         ' A missing property counts as not a Docmo workbook.
-        Is_Workbook_a_DocmoWorkbook = CBool(If(FindPropertyValue(WB, "Settings", "Is Docmo Workbook"), False))
+        Is_Workbook_a_DocmoWorkbook = CBool(If(FindPropertyValue(WB, "Settings", "Is Evrinix Workbook"), False))
     End Function
     Public Function strWBExcelRootDir() As String
         'retrieves the local path of the current Excel (Workbook)
-        strWBExcelRootDir = GetLocalPath(wbDocmo.Path)
+        strWBExcelRootDir = GetLocalPath(wbEvrinix.Path)
     End Function
     Public Function IsExcelAccessible() As Boolean
         Try
@@ -252,7 +252,7 @@ Module Global_Functions
     End Function
     Private Sub P_Exited(sender As Object, e As EventArgs)
         Try
-            ActivateWorkbook_FromAnotherApp(wbDocmo)
+            ActivateWorkbook_FromAnotherApp(wbEvrinix)
         Catch ex As Exception
         End Try
 

@@ -83,7 +83,7 @@ Public Module Pane_Control
 
             Else
                 'Create new pane
-                Pane = .Add(TaskPane, "Docmo", wbDocmo.Windows(1))
+                Pane = .Add(TaskPane, "Docmo", wbEvrinix.Windows(1))
 
             End If
         End With

@@ -23,7 +23,7 @@ Public Class rbn_Main
         If WB Is Nothing Then Return
 
         ' Only show Generation and Support ribbon tabs when the selected workbook is a valid Evrinix Workbook
-        Dim EvrinixEnabled As Boolean = Is_Workbook_a_EvrinixWorkbook(WB)
+        Dim EvrinixEnabled As Boolean = Is_Workbook_a_DocmoWorkbook(WB)
 
         ' This is the inverse of the groups below, so either the enable group or the product
         ' groups are shown, never both.
@@ -90,7 +90,7 @@ Public Class rbn_Main
     Private Sub btn_Emails_Click(sender As Object, e As RibbonControlEventArgs) Handles btn_Emails.Click
         ' The Free-license notice is informational only. Execution continues and the Emails sheet
         ' still opens.
-        If Account_Settings_Interface.GetLicense = Account_Settings_Interface.EvrinixLicense.Free Then
+        If Account_Settings_Interface.GetLicense = Account_Settings_Interface.DocmoLicense.Free Then
             MsgBox("Our email automation feature is not included with the Free license.", MsgBoxStyle.Information, "Evrinix Free Trial License")
         End If
         If Not IsExcelAccessible() Then Return

@@ -58,7 +58,7 @@ Module Server_Comms
             ' non-numeric token throws FormatException, which the final Catch swallows.
             If (outLogMessage IsNot Nothing AndAlso outLogMessage.ToLower.Contains("fail")) Or Convert.ToInt32(outLogToken) < 1 Then
                 Throw New UnauthorizedAccessException(outLogMessage)
-            ElseIf Global_Assets.AuthLicense = Account_Settings_Interface.EvrinixLicense.Free _
+            ElseIf Global_Assets.AuthLicense = Account_Settings_Interface.DocmoLicense.Free _
                 AndAlso Convert.ToInt32(outLogToken) > 100 Then
                 Throw New ArithmeticException("Free production exhausted.")
             End If

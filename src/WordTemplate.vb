@@ -109,7 +109,7 @@ Public Class WordTemplate
             lstRepeatSections = New List(Of ContentControl)
             lstRepeatSections.AddRange(Doc.SelectContentControlsByTag("Docmo").OfType(Of ContentControl).Where(Function(X) X.Type = WdContentControlType.wdContentControlRepeatingSection).ToList)
 
-            Dim wnRepeatIndex As Microsoft.Office.Interop.Excel.Name = GetNameOrNothing(wbDocmo, "docmo_RepeatSectionIndex")
+            Dim wnRepeatIndex As Microsoft.Office.Interop.Excel.Name = GetNameOrNothing(wbEvrinix, "docmo_RepeatSectionIndex")
 
             For Each ccRepeatSection As ContentControl In lstRepeatSections
                 Dim intDetailCount As Integer = GetRepeatingSection_BatchCount(ccRepeatSection)  'Each image ID to replace in each detail range

@@ -12,7 +12,7 @@ Imports Microsoft.Office.Interop
 ''' </summary>
 Partial Public Class ctrl_EmailAttachments
     Inherits Controls.UserControl
-    Implements ComponentModel.INotifyPropertyChanged
+    Implements INotifyPropertyChanged
 
 #Region "Declarations"
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged

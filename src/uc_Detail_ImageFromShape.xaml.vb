@@ -95,7 +95,7 @@ Public Class uc_Detail_ImageFromShape : Implements INotifyPropertyChanged
 
         ' Filled before SetDetailValue so the Contains check sees every shape. Charts are
         ' excluded.
-        For Each ws As Excel.Worksheet In wbDocmo.Worksheets
+        For Each ws As Excel.Worksheet In wbEvrinix.Worksheets
             For Each s As Excel.Shape In ws.Shapes
                 If s.Type <> MsoShapeType.msoChart Then
                     list_Assets.Add(s.Name)

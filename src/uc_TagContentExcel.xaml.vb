@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Data
 Imports System.Windows.Input
 Imports Microsoft.Office.Interop.Excel
-Imports Action = Docmo_Shared.Action
+Imports Action = ZenviNix.Action
 
 Public Class uc_TagContentExcel
 

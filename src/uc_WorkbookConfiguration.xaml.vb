@@ -122,7 +122,7 @@ Public Class uc_WorkbookConfiguration
     Private Sub CreateSheet(sender As Button, e As RoutedEventArgs)
         ' Before:=Sheets(1) makes the new sheet the first tab. The button's Tag is the sheet name,
         ' and the Tag Actions row uses "Actions" to match BuildTagActionsSheet and IsHealthy.
-        Dim WS As Excel.Worksheet = wbDocmo.Worksheets.Add(wbDocmo.Sheets(1))
+        Dim WS As Excel.Worksheet = wbEvrinix.Worksheets.Add(wbEvrinix.Sheets(1))
         WS.Name = sender.Tag
         SetPropertyValue("ConfigSheet", sender.Tag, WS.Name)
 
@@ -135,11 +135,11 @@ Public Class uc_WorkbookConfiguration
         End Select
         ' The status texts are refreshed after the sheet exists, so they can show its new state.
         NotifyAllProperties()
-        FindDocmoWorksheetsInNewWorkbook()
+        FindEvrinixWorksheetsInNewWorkbook()
     End Sub
 
     Private Function BuildSheet(strName As String) As Excel.Worksheet
-        Dim WS As Excel.Worksheet = wbDocmo.Worksheets.Add(wbDocmo.Sheets(1))
+        Dim WS As Excel.Worksheet = wbEvrinix.Worksheets.Add(wbEvrinix.Sheets(1))
         WS.Name = strName
         SetPropertyValue("ConfigSheet", strName, WS.Name)
         Return WS
@@ -412,7 +412,7 @@ Public Class uc_WorkbookConfiguration
 
         ' The lookup runs after every build and before wsFiles is activated, so it sees the sheets
         ' just added.
-        FindDocmoWorksheetsInNewWorkbook()
+        FindEvrinixWorksheetsInNewWorkbook()
         wsFiles.Activate()
         ThisApplication.ScreenUpdating = True
         Config_Success()

@@ -81,7 +81,7 @@ Public Class win_FileMgmt : Implements INotifyPropertyChanged
                 If cbRelativeToRoot.IsChecked Then
                     ' The replace is case-sensitive. With a local root of C:\Pkg,
                     ' C:\Pkg\Forms\a.docx is shown as <root>\Forms\a.docx.
-                    Return Replace(_FileLocation, GetLocalPath(wbDocmo.Path), "<root>")
+                    Return Replace(_FileLocation, GetLocalPath(wbEvrinix.Path), "<root>")
                 Else
                     Return _FileLocation
                 End If
@@ -154,7 +154,7 @@ Public Class win_FileMgmt : Implements INotifyPropertyChanged
 
     Private Sub btnFindFile_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnFindFile.Click
         Dim objDialog As New System.Windows.Forms.OpenFileDialog()
-        objDialog.InitialDirectory = GetLocalPath(wbDocmo.Path)
+        objDialog.InitialDirectory = GetLocalPath(wbEvrinix.Path)
         objDialog.ShowDialog()
         ' Cancelling the dialog leaves FileName empty.
         If objDialog.FileName = "" Then Exit Sub

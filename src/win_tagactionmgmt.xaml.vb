@@ -127,7 +127,7 @@ Partial Public Class win_TagActionMgmt
     Private Sub TabItem_DefineAction_Selected(sender As Object, e As RoutedEventArgs)
         UpdateListOfTags()
         Dispatcher.InvokeAsync(AddressOf UpdateListOfActions, System.Windows.Threading.DispatcherPriority.Input)
-        wbDocmo.Activate()
+        wbEvrinix.Activate()
     End Sub
     Private Sub cb_TargetDocument_DropDownOpened(sender As Object, e As EventArgs) Handles cb_TargetDocument.DropDownOpened
         Dispatcher.InvokeAsync(AddressOf UpdateListOfDocuments, System.Windows.Threading.DispatcherPriority.Input)
@@ -202,7 +202,7 @@ Partial Public Class win_TagActionMgmt
             bccNewTag.LockContentControl = True
             ' Word packs the colour as R + G*256 + B*65536. For example, R=255, G=128, B=0 gives
             ' 255 + 32768 = 33023.
-            bccNewTag.Color = colorDocmo.R + (colorDocmo.G * 256) + (colorDocmo.B * 65536)
+            bccNewTag.Color = colorEvrinix.R + (colorEvrinix.G * 256) + (colorEvrinix.B * 65536)
             bccNewTag.SetPlaceholderText(, , "Docmo content.")
             Dispatcher.InvokeAsync(Sub() UpdateListOfTags())
         End If

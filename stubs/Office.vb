@@ -1,0 +1,14 @@
+' Stand-in for Office's shared library (Microsoft.Office.Core): document properties, custom XML
+' parts held with System.Xml, and the Mso enums the add-in names.
+Namespace Global.Microsoft.Office.Core
+    Public Class DocumentProperty
+    End Class
+    Public Class DocumentProperties
+    End Class
+    Public Class CustomXMLParts
+    End Class
+    Public Class CustomXMLPart
+    End Class
+    Public Class CustomXMLNode
+    End Class
+End Namespace
