@@ -11,4 +11,18 @@ Namespace Global.Microsoft.Office.Core
     End Class
     Public Class CustomXMLNode
     End Class
+    Public Class COMAddIns
+    End Class
+    Public Class COMAddIn
+    End Class
+    Public Class CommandBars
+    End Class
+    Public Class FileDialog
+    End Class
+    Public Enum MsoFileDialogType
+        msoFileDialogOpen = 1
+        msoFileDialogSaveAs = 2
+        msoFileDialogFilePicker = 3
+        msoFileDialogFolderPicker = 4
+    End Enum
 End Namespace
