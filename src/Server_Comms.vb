@@ -17,6 +17,52 @@ Module Server_Comms
                                 "Pwd=YOUR_DB_PASSWORD"})
 
     ''' <summary>
+    ''' Asks the Authenticate procedure whether this account and device may work. On success it
+    ''' sets IsAuthenticated, AuthID, AuthLicense and AuthToken; a refusal, or a server that can't
+    ''' be reached, reaches the caller as an Exception with the message to show.
+    ''' </summary>
+    Public Sub Authenticate2021()
+        Dim UD As New UserDetails(True)
+        Dim strAccountID As String = Account_Settings_Interface.GetAccountID
+        Global_Assets.IsAuthenticated = False
+
+        Using connDataCath As New MySqlConnection(strConnEvrinix_DataCath),
+              cmdDataCath As New MySqlCommand("Authenticate", connDataCath)
+            cmdDataCath.CommandType = CommandType.StoredProcedure
+
+            cmdDataCath.Parameters.AddWithValue("@inAccountID", strAccountID)
+            cmdDataCath.Parameters.Add("@inDeviceName", MySqlDbType.TinyText).Value = UD.DeviceName
+            cmdDataCath.Parameters.Add("@inUserName", MySqlDbType.TinyText).Value = UD.UserName
+            cmdDataCath.Parameters.AddWithValue("@inIPv4", UD.IPv4)
+            cmdDataCath.Parameters.Add("@inDateTime", MySqlDbType.DateTime).Value = DateTime.Now
+
+            cmdDataCath.Parameters.Add("@outAuthID", MySqlDbType.Int32).Direction = ParameterDirection.Output
+            cmdDataCath.Parameters.Add("@outLicense", MySqlDbType.TinyText).Direction = ParameterDirection.Output
+            cmdDataCath.Parameters.Add("@outAuthToken", MySqlDbType.TinyText).Direction = ParameterDirection.Output
+            cmdDataCath.Parameters.Add("@outAuthMessage", MySqlDbType.TinyText).Direction = ParameterDirection.Output
+
+            connDataCath.Open()
+            cmdDataCath.ExecuteNonQuery()
+
+            Dim outAuthID As Integer = If(IsDBNull(cmdDataCath.Parameters("@outAuthID").Value), 0, cmdDataCath.Parameters("@outAuthID").Value)
+            Dim outLicense As String = If(IsDBNull(cmdDataCath.Parameters("@outLicense").Value), Nothing, cmdDataCath.Parameters("@outLicense").Value)
+            Dim outAuthToken As String = If(IsDBNull(cmdDataCath.Parameters("@outAuthToken").Value), Nothing, cmdDataCath.Parameters("@outAuthToken").Value)
+            Dim outAuthMessage As String = If(IsDBNull(cmdDataCath.Parameters("@outAuthMessage").Value), Nothing, cmdDataCath.Parameters("@outAuthMessage").Value)
+
+            ' As in LogProduction2021: a message containing "fail", or no ID, token or licence, is a refusal.
+            If (outAuthMessage IsNot Nothing AndAlso outAuthMessage.ToLower.Contains("fail")) _
+                OrElse outAuthID < 1 OrElse outAuthToken Is Nothing OrElse outLicense Is Nothing Then
+                Throw New Exception(If(outAuthMessage, "Authentication failed."))
+            End If
+
+            Global_Assets.AuthID = outAuthID
+            Global_Assets.AuthLicense = [Enum].Parse(GetType(Account_Settings_Interface.DocmoLicense), outLicense, True)
+            Global_Assets.AuthToken = outAuthToken
+            Global_Assets.IsAuthenticated = True
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Logs one production run through the LogProduction procedure and enforces the licence limit
     ''' from the token it returns. Refusals reach the caller as a plain Exception; every other
     ''' failure is swallowed and shown only in dev mode.
