@@ -48,6 +48,55 @@ Public Class ActOnTagsIn_Word
             Next
         Next
     End Sub
+    'Sets Ac and ccTag, which the routines below read, then runs the routine for the Action Type.
+    Private Sub ActOnTag(A As Action, CC As Microsoft.Office.Interop.Word.ContentControl)
+        Ac = A
+        ccTag = CC
+        Select Case A.ActionType.ToLower.Trim
+            Case "", "-", "n/a", "no action.", "no action"
+            Case "text" : PopulateText()
+            Case "richtext" : PopulateRichText()
+            Case "bold" : ccTag.Range.Font.Bold = IsOn()
+            Case "italic", "italics" : ccTag.Range.Font.Italic = IsOn()
+            Case "strike", "strikethrough", "strike through" : ccTag.Range.Font.StrikeThrough = IsOn()
+            Case "underline"
+                ccTag.Range.Font.Underline = If(IsOn(), Microsoft.Office.Interop.Word.WdUnderline.wdUnderlineSingle, Microsoft.Office.Interop.Word.WdUnderline.wdUnderlineNone)
+            Case "fontsize", "font size"
+                ccTag.Range.Font.Size = Integer.Parse(Text.RegularExpressions.Regex.Match(Trim(Ac.BatchedDetailText(IsRepeatingSection)), "\d+").Value)
+            Case "highlight" : HighlightText()
+            Case "style" : ccTag.Range.Style = Ac.BatchedDetailText(IsRepeatingSection)
+            Case "checkbox" : PopulateCheckBox()
+            Case "table" : InsertTable()
+            Case "tablertf" : InsertTable(True)
+            Case "list" : InsertList()
+            Case "repeat table rows" : RepeatHeaderRows(Ac.BatchedDetailText(IsRepeatingSection))
+            Case "asset image"
+                Dim StrAsset As String = Ac.BatchedDetailText(IsRepeatingSection)
+                ccTag.Range.Text = ""
+                ccTag.Range.InlineShapes.AddPicture(FC.List.First(Function(FI) FI.FClass = "Asset" AndAlso FI.Title = StrAsset).Location.Trim, False, True)
+            Case "image", "file image" : InsertImageFromFile()
+            Case "range", "range image" : InsertImageFromRange()
+            Case "chart", "chart image" : InsertChart()
+            Case "shape", "shape image" : InsertShape()
+            Case "image max width"
+                Dim SngMaxWidth As Single = Ac.BatchedDetailText(IsRepeatingSection)
+                For Each ils As Microsoft.Office.Interop.Word.InlineShape In ccTag.Range.InlineShapes
+                    If ils.Width > SngMaxWidth Then
+                        ils.Height = ils.Height * SngMaxWidth / ils.Width
+                        ils.Width = SngMaxWidth
+                    End If
+                Next
+            Case "content", "document content" : InsertFileContent()
+            Case "exclude" : DeleteContent()
+            Case "empty", "backspace" : ccTag.Range.Text = ""
+            Case Else : Throw New Exception("Unrecognized Action: " & A.ActionType)
+        End Select
+        Action.IncrementGrossExecutions()
+    End Sub
+    'YES, ON or TRUE (at the end of the Detail, in any case) turns a font setting on.
+    Private Function IsOn() As Boolean
+        Return Text.RegularExpressions.Regex.IsMatch(Ac.BatchedDetailText(IsRepeatingSection), "yes$|on$|true$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+    End Function
     Private Sub DeleteContent()
         If Ac.DetailRange.Value = False Then Exit Sub
         'Need to get rid of any/all related objects options such as possible images, tables, tags

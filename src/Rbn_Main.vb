@@ -130,6 +130,9 @@ Public Class rbn_Main
     Private Sub btn_ConfigureSheets_Click(sender As Object, e As RibbonControlEventArgs) Handles btn_ConfigureSheets.Click
         Pane_Control.Load(sidepanel_WorkbookConfiguration)
     End Sub
+    Private Sub btn_SetBatchIndex_Click(sender As Object, e As RibbonControlEventArgs) Handles btn_SetBatchIndex.Click
+        wbEvrinix.Names.Add("evrinix_BatchIndex", "=" & ThisApplication.Selection.Address(External:=True))
+    End Sub
 
     Private Sub btn_Generate_Click(sender As Object, e As RibbonControlEventArgs) Handles btn_ProduceFiles.Click
         Goto_ConfigSheet("Log")

@@ -28,7 +28,7 @@ Public Class Task_Throttle
     ''' <param name="Delay">Amount of time to wait after method has been called; does not prevent other tasking or actions</param>
     ''' <param name="D">Give the security clearance required to enact the action</param>
     ''' <param name="A">Provide a sub() to invoke</param>
-    Public Shared Sub QueueAction(Delay As Integer, D As Windows.Threading.Dispatcher, A As Action)
+    Public Shared Sub QueueAction(Delay As Integer, D As Windows.Threading.Dispatcher, A As System.Action)
         Dim T1 As Task = Task.Delay(Delay)
         ' Each call schedules its own invocation, and repeated calls are not merged.
         T1.ContinueWith(Sub() D.InvokeAsync(A))
@@ -38,7 +38,7 @@ Public Class Task_Throttle
     ''' <param name="Jurisdiction">Any object (logs entries in dictionary as unique)</param>
     ''' <param name="Cooldown">Minimum gap between action calls</param>
     ''' <param name="A">Provide an action sub() for the method to call</param>
-    Public Shared Sub LocalCooldown(Jurisdiction As Object, Cooldown As Integer, A As Action)
+    Public Shared Sub LocalCooldown(Jurisdiction As Object, Cooldown As Integer, A As System.Action)
         ' Calls inside the cooldown are dropped, not deferred. The delay starts only after the
         ' action returns. If the action throws, no new delay is recorded, so the next call runs it
         ' again.

@@ -43,7 +43,7 @@ Public Class uc_TemplateSelection
     'two ways propertyChanged propertys
 
     Public Property TargettedFile As Opened_File = Nothing
-    Public TargetAction As Action
+    Public TargetAction As System.Action
 
     'one way propertyChanged Propertys
 

@@ -5,6 +5,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class uc_WorkbookConfiguration
     Implements INotifyPropertyChanged
+    Private Const FONT_HEADER As String = "Segoe UI"
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
