@@ -22,28 +22,6 @@ Public Class uc_FileManagement
     Private intEditingRow As Integer
     Event PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
 
-    Friend WithEvents grid_Slide As Grid
-    Friend WithEvents MainParent As StackPanel
-    Friend WithEvents btn_UndoRedo As Button
-    Friend WithEvents tb_EditingRow As TextBlock
-    Friend WithEvents btnFindFile As Button
-    Friend WithEvents cb_OpenedFiles As ComboBox
-    Friend WithEvents btn_ShowChooseFile As Button
-    Friend WithEvents btn_OpenFile As Button
-    Friend WithEvents File_Location As TextBlock
-    Friend WithEvents cbRelativeToRoot As CheckBox
-    Friend WithEvents ctrl_Title As ctrl_RangeReference
-    Friend WithEvents ctrl_Action As ctrl_RangeReference
-    Friend WithEvents tbActionDescription As TextBlock
-    Friend WithEvents btnFileTags As Button
-    Friend WithEvents ctrl_File_Naming_Convention As ctrl_RangeReference
-    Friend WithEvents btnFolderTags As Button
-    Friend WithEvents ctrl_Folder_Naming_Convention As ctrl_RangeReference
-    Friend WithEvents ctrl_FileFormats As ctrl_RangeReference
-    Friend WithEvents ctrl_Requirement As ctrl_RangeReference
-    Friend WithEvents btn_GotoDetails As Button
-    Friend WithEvents ctrl_Family As ctrl_RangeReference
-    Friend WithEvents btn_GotoFileSelection As Button
 
     Public ReadOnly Property uc_ActualWidthDoubled As Double
         Get
