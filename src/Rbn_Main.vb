@@ -43,7 +43,7 @@ Public Class rbn_Main
         Dim DelayTask As Task = Task.Delay(500)
         ' The visibility pass waits 500 ms instead of running inside Load. The continuation runs
         ' on the default task scheduler, not on the thread that raised Load.
-        DelayTask.ContinueWith(Sub(t) SetGroupVisibilities(t))
+        DelayTask.ContinueWith(Sub(t) SetGroupVisibilities(Globals.ThisAddIn.Application.ActiveWorkbook))
     End Sub
 
     Public Sub btn_Files_Click(sender As Object, e As RibbonControlEventArgs) Handles btn_Files.Click
@@ -268,7 +268,7 @@ Public Class rbn_Main
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As RibbonControlEventArgs) Handles Button1.Click
-        Dim newnode = AddTagNode(ThisApplication.ActiveWorkbook, "newid", "addresslol")
+        AddTagNode(ThisApplication.ActiveWorkbook, "newid", "addresslol")
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As RibbonControlEventArgs) Handles Button2.Click
