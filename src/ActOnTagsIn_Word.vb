@@ -93,9 +93,9 @@ Public Class ActOnTagsIn_Word
         End Select
         Action.IncrementGrossExecutions()
     End Sub
-    'YES, ON or TRUE (at the end of the Detail, in any case) turns a font setting on.
+    'As in Population_Excel: ON or TRUE (at the end of the Detail, in any case) turns a font setting on.
     Private Function IsOn() As Boolean
-        Return Text.RegularExpressions.Regex.IsMatch(Ac.BatchedDetailText(IsRepeatingSection), "yes$|on$|true$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Return Text.RegularExpressions.Regex.IsMatch(Ac.BatchedDetailText(IsRepeatingSection), "on$|true$", Text.RegularExpressions.RegexOptions.IgnoreCase)
     End Function
     Private Sub DeleteContent()
         If Ac.DetailRange.Value = False Then Exit Sub
