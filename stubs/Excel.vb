@@ -912,11 +912,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Friend Sub New(Book As Workbook, Scope As Worksheet, LocalName As String, RefersTo As Object)
             Me.Book = Book : Me.Scope = Scope : Me.LocalName = LocalName
-            Target = TryCast(RefersTo, Range)
-            If Target Is Nothing Then
-                Formula = CStr(RefersTo)
-                Target = TryCast(Reference.Evaluate(Formula, Book, If(Scope, Book.ActiveWs)), Range)
-            End If
+            Target = If(TryCast(RefersTo, Range), TryCast(Reference.Evaluate(CStr(RefersTo), Book, If(Scope, Book.ActiveWs)), Range))
+            If Target Is Nothing Then Formula = CStr(RefersTo)
         End Sub
 
         ''' <summary>"Sheet1!Local" for a sheet-level name, as Excel shows it.</summary>
