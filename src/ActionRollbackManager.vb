@@ -19,9 +19,9 @@ Public Class ActionRollbackManager
 #End Region
 
 #Region "Undo/Redo toggle properties"
-    Property RestoreModifiedStateAction As System.Delegate
+    Friend Property RestoreModifiedStateAction As WorkbookMethod
 
-    Property RestoreOriginalStateAction As System.Delegate
+    Friend Property RestoreOriginalStateAction As WorkbookMethod
 
     Dim isUndoAllowed As Boolean
 

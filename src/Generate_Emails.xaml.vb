@@ -48,13 +48,13 @@ Class win_GenerateEmails
         Me.DataContext = Me
         Try
             ' A region of one row holds only the header, so there is nothing to list.
-            If wsEmails.Range("eTitle").CurrentRegion.Rows.Count = 1 Then
+            If wsEmails("eTitle").CurrentRegion.Rows.Count = 1 Then
                 Throw New Exception("Please register a email first!")
             Else
-                Dim cReg As Excel.Range = wsEmails.Range("eTitle").CurrentRegion
+                Dim cReg As Excel.Range = wsEmails("eTitle").CurrentRegion
                 ' The rows from the top of the region through the title row are skipped. With the
                 ' region at row 3 and the title at row 4, this gives 2.
-                Dim intTitleRow As Integer = wsEmails.Range("eTitle").Row + 1 - cReg.Row
+                Dim intTitleRow As Integer = wsEmails("eTitle").Row + 1 - cReg.Row
                 cReg = cReg.Resize(cReg.Rows.Count - intTitleRow).Offset(intTitleRow, 0)
                 lstEmails = New ObservableCollection(Of EmailItem)
                 For Each Mail_Row As Excel.Range In cReg.Rows

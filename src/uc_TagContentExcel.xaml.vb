@@ -82,6 +82,14 @@ Public Class uc_TagContentExcel
         ' Add any initialization after the InitializeComponent() call.
         DataContext = Me
     End Sub
+    ''' <summary>
+    ''' Lists wbTemplate's tags and the registered actions, and follows its selection.
+    ''' </summary>
+    Public Sub Initialize()
+        UpdateListOfTags()
+        CurateRegisteredActions()
+        AddHandler wbTemplate.SheetSelectionChange, AddressOf DocumentSelectionChanged
+    End Sub
     Private Sub UpdateListOfTags()
         lstTags.Clear()
         For Each WS As Worksheet In wbTemplate.Worksheets

@@ -112,6 +112,11 @@ Partial Public Class win_TagActionMgmt
         If Not WApp.ActiveDocument Is Nothing Then cb_TargetDocument.SelectedItem = WApp.ActiveDocument.Name
         AddHandler cb_TargetDocument.SelectionChanged, AddressOf cb_TargetDocument_SelectionChanged
     End Sub
+    Private Sub cb_TargetDocument_SelectionChanged(sender As Object, e As SelectionChangedEventArgs)
+        If cb_TargetDocument.SelectedItem Is Nothing Then Exit Sub
+        WApp.App.Documents.OfType(Of Word.Document).First(Function(D) D.Name = cb_TargetDocument.SelectedItem).Activate()
+        UpdateListOfTags()
+    End Sub
     Private Sub cb_Action_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cb_Action.SelectionChanged
         tbActionDescription.Text = cb_Action.SelectedItem.value(0)
         Info_ActionDetail.ToolTip = "For a " & cb_Action.SelectedItem.key & " action, the Detail must be: " & vbCr & vbCr & cb_Action.SelectedItem.value(1)

@@ -231,6 +231,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Application.ActiveBook = Me
             Application.OnWorkbookActivate(Me)
         End Sub
+        Public Event SheetSelectionChange(Sh As Object, Target As Range)
+        Friend Sub OnSheetSelectionChange(Sh As Object, Target As Range)
+            RaiseEvent SheetSelectionChange(Sh, Target)
+        End Sub
 
         Public Sub Close(Optional SaveChanges As Object = Nothing)
             If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then SaveAs(FullName)
@@ -840,6 +844,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function [Select]() As Object
             Sheet.Selected = Cells
             Sheet.Active = Cell(R1, C1)
+            Sheet.Book.OnSheetSelectionChange(Sheet, Sheet.Selected)
             Return True
         End Function
         Public Function Activate() As Object

@@ -649,6 +649,10 @@ Namespace Global.Microsoft.Office.Interop.Word
         wdContentControlTags = 1
         wdContentControlHidden = 2
     End Enum
+    Public Enum WdUnderline
+        wdUnderlineNone = 0
+        wdUnderlineSingle = 1
+    End Enum
     Public Enum WdColorIndex
         wdAuto = 0
         wdBlack = 1
