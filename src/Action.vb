@@ -69,8 +69,10 @@ Public Class Action
         Dim intIndex As Integer = If(IsRepeatingSection, BatchIndex_RepeatingSection, BatchIndex_Template)
         Dim rngDetails As Excel.Range = rngGetFromDetail(DetailRange)
         If rngDetails IsNot Nothing Then Return rngDetails.Cells(intIndex).Text
-        'The formula gives values rather than cells.
-        Dim arrDetails As Array = wsTagActions.Evaluate(Regex.Replace(DetailRange.Formula.ToString.TrimStart("="), "(?<!\[)@", ""))
-        Return CStr(arrDetails.Cast(Of Object).ElementAt(intIndex - 1))
+        Return CStr(EvaluatedDetails().Cast(Of Object).ElementAt(intIndex - 1))
+    End Function
+    'The formula gives values rather than cells: they are evaluated on wsTagActions, as intGetDetailBatchCount counts them.
+    Private Function EvaluatedDetails() As Array
+        Return wsTagActions.Evaluate(Regex.Replace(DetailRange.Formula.ToString.TrimStart("="), "(?<!\[)@", ""))
     End Function
 End Class

@@ -139,8 +139,7 @@ Public Class ActionRollbackManager
         'being created for one toggle.
         IsChangeTrackingOn = False
 
-        ' Both delegates must be WorkbookMethod instances set before the command can run. Another
-        ' delegate type fails the cast, and Nothing fails when invoked.
+        ' Both delegates must be set before the command can run; Nothing fails when invoked.
         Dim UndoAction As WorkbookMethod = CType(RestoreModifiedStateAction, WorkbookMethod)
         Dim RedoAction As WorkbookMethod = CType(RestoreOriginalStateAction, WorkbookMethod)
 
