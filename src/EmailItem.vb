@@ -1,5 +1,4 @@
 Imports Microsoft.Office.Interop
-Imports System.Text.RegularExpressions
 
 Public Class EmailItem
     Implements ComponentModel.INotifyPropertyChanged
@@ -69,25 +68,8 @@ Public Class EmailItem
     'Batch Item Array Lengths
     ReadOnly Property BatchCount As Integer
         Get
-            'Take the value of the longest run among the tagged fields.
-            Dim intRunCount As Integer = 1
-            Dim ltgString As String = Addresses & CC & BCC & Subject
-
-            'Stop and return zero if tags are not balanced.
-            If ltgString.Split(">").Count <> ltgString.Split("<").Count Then Return 0
-
-            ltgString = ltgString.Replace("<root>", "")
-            Dim objTag As Action
-            For Each tag As Match In Regex.Matches(ltgString, "<.*?>", RegexOptions.IgnoreCase)
-                objTag = AC.List.Find(Function(X) "<" & X.TagID & ">" = tag.Value _
-                                                                   AndAlso X.ActionType = "Text")
-                If Not IsNothing(objTag) AndAlso
-                    objTag.DetailRange.HasFormula Then
-                    intRunCount = Math.Max(intRunCount, intGetDetailBatchCount(objTag.DetailRange))
-                End If
-            Next
-
-            Return intRunCount
+            'The longest run among the tagged fields, counted as FileItem counts its names.
+            Return FileItem.intGetBatchCount(Addresses & CC & BCC & Subject)
         End Get
     End Property
 

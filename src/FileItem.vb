@@ -96,9 +96,15 @@ Public Class FileItem
     'Batch Item Array Lengths
     ReadOnly Property BatchCount As Integer
         Get
+            Return intGetBatchCount(Directory() & Filename())
+        End Get
+    End Property
+    ''' <summary>
+    ''' The batch count of a tagged string; EmailItem counts its fields with it too.
+    ''' </summary>
+    Shared Function intGetBatchCount(ltgFileString As String) As Integer
             'We need this for batch Export running.  Take the value of the longest run.
             Dim intRunCount As Integer = 1
-            Dim ltgFileString As String = Directory() & Filename()
 
             'Stop and return zero if tags are not balanced.
             Dim arrShortBrackets = ltgFileString.Split(">")
@@ -128,8 +134,7 @@ Public Class FileItem
 
             'We have a countable number of details
             Return intRunCount
-        End Get
-    End Property
+    End Function
 
     'File Functions
     Function Extension() As String

@@ -30,21 +30,10 @@ Namespace Global.Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Items
-        Implements IEnumerable
-        Friend ReadOnly List As New List(Of Object)
-        Default Public ReadOnly Property Item(Index As Integer) As Object
-            Get
-                Return List(Index - 1)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
+        Inherits Microsoft.Office.Interop.Word.ItemList(Of Object)
+        Friend Sub New()
+            MyBase.New(Nothing)
+        End Sub
     End Class
 
     Public Class MailItem
@@ -67,21 +56,10 @@ Namespace Global.Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class Attachments
-        Implements IEnumerable
-        Friend ReadOnly List As New List(Of Attachment)
-        Default Public ReadOnly Property Item(Index As Integer) As Attachment
-            Get
-                Return List(Index - 1)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
+        Inherits Microsoft.Office.Interop.Word.ItemList(Of Attachment)
+        Friend Sub New()
+            MyBase.New(Nothing)
+        End Sub
         ''' <summary>Attaches the file at Source, which must exist, as Outlook requires.</summary>
         Public Function Add(Source As String, Optional Type As Object = Nothing, Optional Position As Object = Nothing, Optional DisplayName As Object = Nothing) As Attachment
             If Not IO.File.Exists(Source) Then Throw New IO.FileNotFoundException("Cannot find this file. Verify the path and file name are correct.", Source)
