@@ -99,7 +99,6 @@ Public Class EmailItem
             If strEntry = "" Then Continue For
             FI = FC.List.Find(Function(X) X.Title = strEntry)
             Dim strPath As String = If(FI Is Nothing, strEntry, FI.FindMostRecentSaveName)
-            If strPath Is Nothing Then Throw New Exception("No produced file found for attachment: " & strEntry)
             Mail.Attachments.Add(strPath)
         Next
 
