@@ -91,7 +91,7 @@ Public Class EmailItem
             If WApp Is Nothing Then WApp = New WordApp(True, False) : Action.appWord = WApp.App
             Dim WTemplate As New WordTemplate(WApp.Open(FI.Location))
             WTemplate.Populate(FI.Title)
-            Mail.HTMLBody = IO.File.ReadAllText(WTemplate.Save(FI, "HTML"))
+            Mail.HTMLBody = IO.File.ReadAllText(WTemplate.Save(FI, "HTML"), Text.Encoding.Default)
         End If
 
         'Each attachment is a registered file (its latest produced file) or a path.

@@ -69,9 +69,12 @@ Partial Public Class ctrl_EmailAttachmentItem
         If ofdAttachment.FileName = "" Then Exit Sub
 
 
-        ' The dropdown reacts to text changes only while it has keyboard focus, so this line alone
-        ' may not raise AttachmentChanged.
+        ' The dropdown reacts to text changes only while it has keyboard focus, so the change is
+        ' published here.
         ctrl_Attachment.cb_Files.Text = ofdAttachment.FileName
+
+        ' Publish response.
+        RaiseEvent AttachmentChanged(sender, e)
 
     End Sub
 #End Region

@@ -84,6 +84,9 @@ Partial Public Class ctrl_FilesDropdown
 
         Try
             cb_Files.SelectedIndex = list_Files.FindIndex(Function(X) X = RegisteredTitle)
+
+            ' An entry that isn't a registered title (a browsed path) shows as free text.
+            If IsEditable AndAlso cb_Files.SelectedIndex = -1 Then cb_Files.Text = RegisteredTitle
         Catch ex As Exception
 
         End Try
