@@ -20,6 +20,7 @@ Module Action_AutoRegistration
             Case Else
                 Exit Sub
         End Select
+        Pane_Control.TemplateSelection_WPF.TargettedFile = TargettedFile
     End Sub
 
     Public Sub Prelude()
@@ -37,8 +38,8 @@ Module Action_AutoRegistration
 
     'Auto-generate ALL actions for a given file.
     Public Sub AutoRegisterActions()
-        ' Replaces any file set by InitializeForQuickRegistration with the one chosen in the
-        ' selection pane. A file type other than Word or Excel does nothing.
+        ' The file chosen in the selection pane, or the one InitializeForQuickRegistration handed
+        ' it. A file type other than Word or Excel does nothing.
         TargettedFile = Pane_Control.TemplateSelection_WPF.TargettedFile
         Select Case TargettedFile.FileType
             Case Opened_File.FileTypes.Word : CreateActionForAllTags_Word()

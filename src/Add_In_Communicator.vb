@@ -36,9 +36,7 @@ Public Class AddInUtilities
         Goto_ConfigSheet("Actions")
         Pane_Control.Load(Pane_Control.sidepanel_ActionManagement)
         Try
-            ' Targets the row just below the region, assuming it starts at aActionType. A header
-            ' at row 3 with a 10-row region gives row 13.
-            CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).PointToSelection(wsTagActions.Range("aActionType").Row + wsTagActions.Range("aActionType").CurrentRegion.Rows.Count)
+            CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).PointToSelection(row_GetNextEmpty(wsTagActions))
             CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).Initialize_ActionQuickRegistration(TargetWordDoc)
         Catch ex As Exception
             MsgBox("Cannot load sidepanel while worksheet is being edited by user.", Microsoft.VisualBasic.MsgBoxStyle.Information, "Docmo")

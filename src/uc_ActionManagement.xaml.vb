@@ -355,7 +355,7 @@ Public Class uc_ActionManagement
     Private Sub btn_QuickRegisterActions_Click(sender As Object, e As RoutedEventArgs) Handles btn_QuickRegisterActions.Click
         btn_QuickRegisterActions.Visibility = Visibility.Hidden
         Action_AutoRegistration.AutoRegisterActions()
-        PointToSelection(11)
+        PointToSelection(row_GetNextEmpty(wsTagActions))
     End Sub
     Private Sub SetGuideVisibility()
         ' Counts filled cells in the 10000 rows below each header and takes the smaller count. For
