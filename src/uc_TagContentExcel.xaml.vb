@@ -103,7 +103,7 @@ Public Class uc_TagContentExcel
     Private Sub CurateRegisteredActions()
         ' The actions sheet lists one action per row in the region around the cell named "aTagID".
         ' Each Action is built from its row number.
-        Dim TempList As Range = wbTemplate.Sheets(wsTagActions.Name).Range("aTagID").CurrentRegion
+        Dim TempList As Range = wsTagActions.Range("aTagID").CurrentRegion
         ' CurrentRegion includes the header row, so it drops one row and shifts down one. A region
         ' of 5 rows gives the 4 rows below the header. A header-only region still yields the
         ' single row beneath it.
@@ -125,7 +125,7 @@ Public Class uc_TagContentExcel
     Private Sub EditTagMode()
         If boolSelectionIsTagged(wbTemplate.Application.Selection) Then
             SwitchMode(gridButtonControls, 2)
-            lbTags.SelectedItem = New DocmoTag(wbTemplate.Application.Selection.name).TagID
+            lbTags.SelectedItem = lstTags.FirstOrDefault(Function(T) T.Name.Name = wbTemplate.Application.Selection.Name.Name)
         Else
             SwitchMode(gridButtonControls, 1)
         End If
@@ -146,7 +146,7 @@ Public Class uc_TagContentExcel
             ' Spaces become underscores. The first try is the bare text, then "\\2", "\\3" and so
             ' on, until no name with that text exists on the sheet.
             NewName = Replace(text_TagID.Text, " ", "_") & IIf(counter > 1, "\\" & counter, "")
-            N = GetNameOrNothing(WS, NewName)
+            N = WS.Names.OfType(Of Name).FirstOrDefault(Function(X) Split(X.Name, "!").Last = NewName)
             counter += 1
         Loop Until N Is Nothing
 
@@ -173,7 +173,7 @@ Public Class uc_TagContentExcel
         ' The search wraps around the sheet. It stops on no match or when it returns to the cell
         ' that was active at the start.
         Do Until (C Is Nothing) OrElse (C.Address = FirstAddress.Address)
-            If boolSelectionIsTagged(wbTemplate.Application.Selection) Then
+            If Not boolSelectionIsTagged(C) Then
                 C.Activate()
                 Result = MsgBox("Tag this occurrence?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "Tag?")
                 If Result = MessageBoxResult.Yes Then
