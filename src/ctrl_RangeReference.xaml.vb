@@ -350,7 +350,12 @@ Public Class ctrl_RangeReference
     ''' </summary>
     Public Sub SetRangeValueAndFormula(rangeValue As String, rangeFormula As String)
         RangeSource.Value = rangeValue
+        ' The value is already in the cell: showing it doesn't queue a write that would overwrite
+        ' the formula below.
+        Dim ignoreFocusAtTime As Boolean = Me.IgnoreFocusOnUpdate
+        Me.IgnoreFocusOnUpdate = False
         Me.RangeValue = rangeValue
+        Me.IgnoreFocusOnUpdate = ignoreFocusAtTime
         If Not String.IsNullOrEmpty(rangeFormula) AndAlso rangeFormula <> "<No formula.>" Then
             RangeSource.Formula = rangeFormula
             Me.RangeFormula = rangeFormula
