@@ -93,12 +93,12 @@ Public Class ActOnTagsIn_Word
         End Select
         Action.IncrementGrossExecutions()
     End Sub
-    'As in Population_Excel: ON or TRUE (at the end of the Detail, in any case) turns a font setting on.
+    'As in Population_Excel: YES, ON or TRUE (at the end of the Detail, in any case) turns a font setting or Exclude on.
     Private Function IsOn() As Boolean
-        Return Text.RegularExpressions.Regex.IsMatch(Ac.BatchedDetailText(IsRepeatingSection), "on$|true$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Return Text.RegularExpressions.Regex.IsMatch(Ac.BatchedDetailText(IsRepeatingSection), "yes$|on$|true$", Text.RegularExpressions.RegexOptions.IgnoreCase)
     End Function
     Private Sub DeleteContent()
-        If Ac.DetailRange.Value = False Then Exit Sub
+        If Not IsOn() Then Exit Sub
         'Need to get rid of any/all related objects options such as possible images, tables, tags
         Try
             For Each cc As Microsoft.Office.Interop.Word.ContentControl In ccTag.Range.ContentControls

@@ -19,15 +19,15 @@ Module Population_Excel
             Case "text"
                 PopulateText()
             Case "bold"
-                ' True only when DetailText ends in "on" or "true" in any case; any other text
+                ' True only when DetailText ends in "yes", "on" or "true" in any case; any other text
                 ' turns the font style off.
-                R.Font.Bold = Regex.IsMatch(A.DetailText, "on$|true$", RegexOptions.IgnoreCase)
+                R.Font.Bold = Regex.IsMatch(A.DetailText, "yes$|on$|true$", RegexOptions.IgnoreCase)
             Case "italic", "italics"
-                R.Font.Italic = Regex.IsMatch(A.DetailText, "on$|true$", RegexOptions.IgnoreCase)
+                R.Font.Italic = Regex.IsMatch(A.DetailText, "yes$|on$|true$", RegexOptions.IgnoreCase)
             Case "strike", "strikethrough", "strike through"
-                R.Font.Strikethrough = Regex.IsMatch(A.DetailText, "on$|true$", RegexOptions.IgnoreCase)
+                R.Font.Strikethrough = Regex.IsMatch(A.DetailText, "yes$|on$|true$", RegexOptions.IgnoreCase)
             Case "underline"
-                R.Font.Underline = Regex.IsMatch(A.DetailText, "on$|true$", RegexOptions.IgnoreCase)
+                R.Font.Underline = Regex.IsMatch(A.DetailText, "yes$|on$|true$", RegexOptions.IgnoreCase)
             Case "fontsize", "font size"
                 ' Takes the first run of digits, e.g. "12pt" gives 12. Text with no digits throws.
                 R.Font.Size = Integer.Parse(Regex.Match(VB.Trim(A.DetailText), "\d+").Value)

@@ -19,8 +19,10 @@ Public Class PopulationExcelTests
 
         ZenviNix.ActOnTag(NewAction("Bold", "Bold: On"), WS.Range("B2"))
         Assert.True(WS.Range("B2").Font.Bold)
-        ZenviNix.ActOnTag(NewAction("bold", "Yes"), WS.Range("B2"))
+        ZenviNix.ActOnTag(NewAction("bold", "No"), WS.Range("B2"))
         Assert.False(WS.Range("B2").Font.Bold)
+        ZenviNix.ActOnTag(NewAction("bold", "Yes"), WS.Range("B2"))
+        Assert.True(WS.Range("B2").Font.Bold)
 
         ZenviNix.ActOnTag(NewAction("Font Size", "14pt"), WS.Range("B2"))
         Assert.Equal(14, CInt(WS.Range("B2").Font.Size))
