@@ -55,11 +55,11 @@ Public Class FileItem
     Property RequiredFormula As String
 
     ''' <summary>
-    ''' Matching ignores case, so "Required", "required" and "True" all count as required.
+    ''' Matching ignores case, so "Required", "required", "Auto" and "True" all count as required.
     ''' </summary>
     ReadOnly Property IsRequired As String
         Get
-            Return (Required.ToUpper = "REQUIRED") Or
+            Return (Required.ToUpper = "REQUIRED") Or (Required.ToUpper = "AUTO") Or
                    (Required.ToUpper = "TRUE")
         End Get
     End Property
@@ -89,7 +89,7 @@ Public Class FileItem
     ReadOnly Property DoesGenerate() As Boolean
         Get
             ' Exact, case-sensitive match. Any other class value does not generate.
-            Return ((FClass = "File") Or (FClass = "Document") Or (FClass = "Template") Or (FClass = "Folder") Or (FClass = "Batch Template"))
+            Return ((FClass = "File") Or (FClass = "Static") Or (FClass = "Document") Or (FClass = "Template") Or (FClass = "Folder") Or (FClass = "Batch Template"))
         End Get
     End Property
 

@@ -397,7 +397,7 @@ Public Class win_Generate
                         s = IIf(BatchCount > 1, " (" & Action.BatchIndex_Template & " of " & BatchCount & ")", "")
 
                         Select Case FItem.FClass
-                            Case "File", "Document" 'Distribute
+                            Case "File", "Static", "Document" 'Distribute
                                 ' Each pass adds the file's share divided by the batch count.
                                 ' Example: 24500 over 5 passes adds 4900, or 4.9%.
                                 BGWorker.ReportProgress(AjustedStepPerFile / BatchCount, New Progress("Distributing", FItem.Title))
