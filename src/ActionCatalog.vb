@@ -5,11 +5,9 @@ Public Class ActionCatalog
         ThisApplication = Globals.ThisAddIn.Application
 
         Dim c_Rows As Excel.Range = rng_GetCatalogRange(wsTagActions) 'This is so before Tag activity, source data can be refreshed by end user if needed.
-        ' If the catalog range is missing, List is never created and stays Nothing, so callers
-        ' must check it before use.
-        If c_Rows Is Nothing Then Exit Sub
-
+        ' If the catalog range is missing (no rows yet), List stays empty.
         List = New List(Of Action)
+        If c_Rows Is Nothing Then Exit Sub
 
         For Each ColAbove_Row As Excel.Range In c_Rows.Rows
             Dim c_CurrentTagType As Excel.Range = ThisApplication.Intersect(wsTagActions.Range("aActionType").EntireColumn, ColAbove_Row)
