@@ -23,7 +23,8 @@ Module Workbook_Accessibility
     End Sub
 
     Public Function IsWorksheetExisting(ByVal wsName As String) As Boolean
-        Return Not IsNothing(wbEvrinix.Worksheets(wsName))
+        ' Worksheets(wsName) throws for a missing name, so the names are searched, ignoring case as it does.
+        Return wbEvrinix.Worksheets.OfType(Of Excel.Worksheet)().Any(Function(X) String.Equals(X.Name, wsName, StringComparison.OrdinalIgnoreCase))
     End Function
 
 End Module
