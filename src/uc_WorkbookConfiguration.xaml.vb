@@ -52,13 +52,9 @@ Public Class uc_WorkbookConfiguration
 
     Private Sub NotifyAllProperties()
         ' Raised on a thread-pool task, so the caller does not wait for the bindings to re-read.
-        ' Each name is a parameterised property, and every row bound to it refreshes.
-        Task.Run(Sub()
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CreateVis"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("LocateVis"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("RegisteredText"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("DetectedText"))
-                 End Sub)
+        ' An empty name means every property changed, so every binding re-reads, the rows' indexer
+        ' bindings too.
+        Task.Run(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(String.Empty)))
     End Sub
     ''' <summary>
     ''' Locating only refreshes the status texts.
@@ -68,10 +64,20 @@ Public Class uc_WorkbookConfiguration
 
     End Sub
     ''' <summary>
-    ''' This is the class's Default property, so a WPF indexer binding such as [Log] resolves here.
+    ''' This is the class's Default property, so a WPF indexer binding such as [Log,CreateVis]
+    ''' (written [Log\,CreateVis] in the XAML, as a bare comma ends a markup extension's argument)
+    ''' resolves here, to that property for that sheet. WPF cannot pass an argument to a named
+    ''' parameterised property itself.
+    ''' </summary>
+    Default ReadOnly Property Item(ConfigSheet As String, Member As String) As Object
+        Get
+            Return CallByName(Me, Member, vbGet, ConfigSheet)
+        End Get
+    End Property
+    ''' <summary>
     ''' Create shows only for diagnosis 2 or 3, never for a healthy sheet.
     ''' </summary>
-    Default ReadOnly Property CreateVis(ConfigSheet As String) As Visibility
+    ReadOnly Property CreateVis(ConfigSheet As String) As Visibility
         Get
             Dim Diagnosis As Byte
             If Config_Sheet_Mgmt.IsHealthy(ConfigSheet, Diagnosis) Then Return Visibility.Collapsed
