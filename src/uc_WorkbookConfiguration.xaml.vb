@@ -405,17 +405,17 @@ Public Class uc_WorkbookConfiguration
         ' Turned off while sheets are built and formatted, and turned back on before the guide is
         ' shown.
         ThisApplication.ScreenUpdating = False
-        Dim Diagnosis As Byte
-        ' Diagnosis is reused for each sheet and only 3 (neither registered nor detected) triggers
-        ' a build. A sheet at 2 is left as it is.
-        Config_Sheet_Mgmt.IsHealthy("Log", Diagnosis)
-        If Diagnosis = 3 Then BuildLogSheet()
-        Config_Sheet_Mgmt.IsHealthy("Emails", Diagnosis)
-        If Diagnosis = 3 Then BuildEmailsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Actions", Diagnosis)
-        If Diagnosis = 3 Then BuildTagActionsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Files", Diagnosis)
-        If Diagnosis = 3 Then BuildFilesSheet()
+        Dim LogDiagnosis, EmailsDiagnosis, ActionsDiagnosis, FilesDiagnosis As Byte
+        ' Each sheet has its own diagnosis, as IsHealthy leaves it unchanged for a healthy sheet.
+        ' Only 3 (neither registered nor detected) triggers a build. A sheet at 2 is left as it is.
+        Config_Sheet_Mgmt.IsHealthy("Log", LogDiagnosis)
+        If LogDiagnosis = 3 Then BuildLogSheet()
+        Config_Sheet_Mgmt.IsHealthy("Emails", EmailsDiagnosis)
+        If EmailsDiagnosis = 3 Then BuildEmailsSheet()
+        Config_Sheet_Mgmt.IsHealthy("Actions", ActionsDiagnosis)
+        If ActionsDiagnosis = 3 Then BuildTagActionsSheet()
+        Config_Sheet_Mgmt.IsHealthy("Files", FilesDiagnosis)
+        If FilesDiagnosis = 3 Then BuildFilesSheet()
 
         ' The lookup runs after every build and before wsFiles is activated, so it sees the sheets
         ' just added.

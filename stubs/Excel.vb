@@ -333,7 +333,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Public ReadOnly Property Parent As Object
+        Private SheetName As String
+        ''' <summary>Excel refuses a name another sheet of the workbook holds, in any case.</summary>
         Public Property Name As String
+            Get
+                Return SheetName
+            End Get
+            Set(value As String)
+                If Book.Worksheets.Any(Function(X) X IsNot Me AndAlso String.Equals(X.Name, value, StringComparison.OrdinalIgnoreCase)) Then Throw Reference.Refused()
+                SheetName = value
+            End Set
+        End Property
         Public ReadOnly Property CodeName As String
         Public Property Visible As XlSheetVisibility = XlSheetVisibility.xlSheetVisible
         Public ReadOnly Property Tab As New Tab
