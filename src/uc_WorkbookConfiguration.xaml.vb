@@ -52,13 +52,9 @@ Public Class uc_WorkbookConfiguration
 
     Private Sub NotifyAllProperties()
         ' Raised on a thread-pool task, so the caller does not wait for the bindings to re-read.
-        ' Each name is a parameterised property, and every row bound to it refreshes.
-        Task.Run(Sub()
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("CreateVis"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("LocateVis"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("RegisteredText"))
-                     RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("DetectedText"))
-                 End Sub)
+        ' An empty name means every property changed, so every binding re-reads, the rows' indexer
+        ' bindings too.
+        Task.Run(Sub() RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(String.Empty)))
     End Sub
     ''' <summary>
     ''' Locating only refreshes the status texts.
@@ -68,10 +64,20 @@ Public Class uc_WorkbookConfiguration
 
     End Sub
     ''' <summary>
-    ''' This is the class's Default property, so a WPF indexer binding such as [Log] resolves here.
+    ''' This is the class's Default property, so a WPF indexer binding such as [Log,CreateVis]
+    ''' (written [Log\,CreateVis] in the XAML, as a bare comma ends a markup extension's argument)
+    ''' resolves here, to that property for that sheet. WPF cannot pass an argument to a named
+    ''' parameterised property itself.
+    ''' </summary>
+    Default ReadOnly Property Item(ConfigSheet As String, Member As String) As Object
+        Get
+            Return CallByName(Me, Member, vbGet, ConfigSheet)
+        End Get
+    End Property
+    ''' <summary>
     ''' Create shows only for diagnosis 2 or 3, never for a healthy sheet.
     ''' </summary>
-    Default ReadOnly Property CreateVis(ConfigSheet As String) As Visibility
+    ReadOnly Property CreateVis(ConfigSheet As String) As Visibility
         Get
             Dim Diagnosis As Byte
             If Config_Sheet_Mgmt.IsHealthy(ConfigSheet, Diagnosis) Then Return Visibility.Collapsed
@@ -399,17 +405,17 @@ Public Class uc_WorkbookConfiguration
         ' Turned off while sheets are built and formatted, and turned back on before the guide is
         ' shown.
         ThisApplication.ScreenUpdating = False
-        Dim Diagnosis As Byte
-        ' Diagnosis is reused for each sheet and only 3 (neither registered nor detected) triggers
-        ' a build. A sheet at 2 is left as it is.
-        Config_Sheet_Mgmt.IsHealthy("Log", Diagnosis)
-        If Diagnosis = 3 Then BuildLogSheet()
-        Config_Sheet_Mgmt.IsHealthy("Emails", Diagnosis)
-        If Diagnosis = 3 Then BuildEmailsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Actions", Diagnosis)
-        If Diagnosis = 3 Then BuildTagActionsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Files", Diagnosis)
-        If Diagnosis = 3 Then BuildFilesSheet()
+        Dim LogDiagnosis, EmailsDiagnosis, ActionsDiagnosis, FilesDiagnosis As Byte
+        ' Each sheet has its own diagnosis, as IsHealthy leaves it unchanged for a healthy sheet.
+        ' Only 3 (neither registered nor detected) triggers a build. A sheet at 2 is left as it is.
+        Config_Sheet_Mgmt.IsHealthy("Log", LogDiagnosis)
+        If LogDiagnosis = 3 Then BuildLogSheet()
+        Config_Sheet_Mgmt.IsHealthy("Emails", EmailsDiagnosis)
+        If EmailsDiagnosis = 3 Then BuildEmailsSheet()
+        Config_Sheet_Mgmt.IsHealthy("Actions", ActionsDiagnosis)
+        If ActionsDiagnosis = 3 Then BuildTagActionsSheet()
+        Config_Sheet_Mgmt.IsHealthy("Files", FilesDiagnosis)
+        If FilesDiagnosis = 3 Then BuildFilesSheet()
 
         ' The lookup runs after every build and before wsFiles is activated, so it sees the sheets
         ' just added.
