@@ -103,12 +103,10 @@ Public Class uc_TagContentExcel
     Private Sub CurateRegisteredActions()
         ' The actions sheet lists one action per row in the region around the cell named "aTagID".
         ' Each Action is built from its row number.
-        Dim TempList As Range = wsTagActions.Range("aTagID").CurrentRegion
-        ' CurrentRegion includes the header row, so it drops one row and shifts down one. A region
-        ' of 5 rows gives the 4 rows below the header. A header-only region still yields the
-        ' single row beneath it.
-        TempList = TempList.Resize(Math.Max(TempList.Rows.Count - 1, 1)).Offset(1)
+        ' The catalogue's rows below the sheet's title and headers; Nothing when there are none.
+        Dim TempList As Range = rng_GetCatalogRange(wsTagActions)
         lstActions.Clear()
+        If TempList Is Nothing Then Exit Sub
         For Each R As Range In TempList.Rows
             lstActions.Add(New Action(R.Row))
         Next
