@@ -11,9 +11,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Event SheetDeactivate(Sh As Object)
 
         Friend ActiveBook As Workbook
-        ' The copied range, shape or chart, and whether it was copied as a picture.
-        Friend Clipboard As Object
-        Friend ClipboardPicture As Boolean
+        ' The copied range, shape or chart, and whether it was copied as a picture: one clipboard
+        ' for all the stand-ins, as Windows has one, so what Excel copies Word pastes.
+        Friend Shared Clipboard As Object
+        Friend Shared ClipboardPicture As Boolean
         ' The last Find, which FindNext repeats.
         Friend FindWhat As String, FindWhole As Boolean
 
@@ -46,11 +47,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return New Microsoft.Office.Core.CommandBars()
             End Get
         End Property
-        Public ReadOnly Property FileDialog(Type As Microsoft.Office.Core.MsoFileDialogType) As Microsoft.Office.Core.FileDialog
-            Get
-                Return New Microsoft.Office.Core.FileDialog()
-            End Get
-        End Property
         ' There is no Excel window here.
         Public ReadOnly Property Hwnd As Integer = 0
 
@@ -72,11 +68,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property ActiveWorkbook As Workbook
             Get
                 Return ActiveBook
-            End Get
-        End Property
-        Public ReadOnly Property ActiveSheet As Object
-            Get
-                Return ActiveBook?.ActiveSheet
             End Get
         End Property
         Private ReadOnly Property Ws As Worksheet
@@ -115,11 +106,26 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return New Range(Arg1.Sheet, R1, C1, R2, C2)
         End Function
 
-        ''' <summary>No one is at the keyboard here, so the box is cancelled: Excel then returns False.</summary>
+        ''' <summary>
+        ''' Asks in a small window. Type 8 gives the range that the typed address or name refers to,
+        ''' asking again until it refers to one; any other Type the typed text. False when cancelled.
+        ''' </summary>
         Public Function InputBox(Prompt As String, Optional Title As Object = Nothing, Optional [Default] As Object = Nothing,
                                  Optional Left As Object = Nothing, Optional Top As Object = Nothing, Optional HelpFile As Object = Nothing,
                                  Optional HelpContextID As Object = Nothing, Optional Type As Object = Nothing) As Object
-            Return False
+            Using Box As New System.Windows.Forms.Form With {.Text = CStr(Title), .ClientSize = New System.Drawing.Size(400, 130), .FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog}
+                Dim Answer As New System.Windows.Forms.TextBox With {.Text = If(TypeOf [Default] Is System.Reflection.Missing, "", CStr([Default])), .Bounds = New System.Drawing.Rectangle(10, 65, 380, 20)}
+                Dim OK As New System.Windows.Forms.Button With {.Text = "OK", .DialogResult = System.Windows.Forms.DialogResult.OK, .Bounds = New System.Drawing.Rectangle(230, 95, 75, 25)}
+                Dim Cancel As New System.Windows.Forms.Button With {.Text = "Cancel", .DialogResult = System.Windows.Forms.DialogResult.Cancel, .Bounds = New System.Drawing.Rectangle(315, 95, 75, 25)}
+                Box.Controls.AddRange({New System.Windows.Forms.Label With {.Text = Prompt, .Bounds = New System.Drawing.Rectangle(10, 10, 380, 50)}, Answer, OK, Cancel})
+                Box.AcceptButton = OK : Box.CancelButton = Cancel
+                Do
+                    If Box.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return False
+                    If CInt(Type) <> 8 Then Return Answer.Text
+                    Dim Found = Reference.Find(Answer.Text, ActiveBook, Ws)
+                    If Found IsNot Nothing Then Return Found
+                Loop
+            End Using
         End Function
     End Class
 
@@ -161,7 +167,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Sub New(App As Application)
             Me.App = App
         End Sub
-        Public Function Add(Optional Template As Object = Nothing) As Workbook
+        Public Function Add() As Workbook
             Counter += 1
             Return Opened(New WorkbookClass(App, "Book" & Counter, ""))
         End Function
@@ -294,12 +300,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend Sub New(WB As Workbook)
             Me.WB = WB
         End Sub
-        ''' <summary>Adds a sheet before Before, after After, or before the active sheet, and activates it.</summary>
-        Public Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing) As Worksheet
+        ''' <summary>Adds a sheet before Before, or before the active sheet, and activates it.</summary>
+        Public Function Add(Optional Before As Object = Nothing) As Worksheet
             WB.SheetCounter += 1
             Dim WS As New Worksheet(WB, "Sheet" & WB.SheetCounter)
-            List.Insert(If(Before IsNot Nothing, List.IndexOf(Before), If(After IsNot Nothing, List.IndexOf(After) + 1,
-                        If(WB.ActiveWs Is Nothing, List.Count, List.IndexOf(WB.ActiveWs)))), WS)
+            List.Insert(If(Before IsNot Nothing, List.IndexOf(Before), If(WB.ActiveWs Is Nothing, List.Count, List.IndexOf(WB.ActiveWs))), WS)
             ' The first sheet, made with the workbook, is just its active sheet.
             If WB.ActiveWs IsNot Nothing Then WS.Activate()
             Return WS
@@ -319,7 +324,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
             CodeName = Name
             Selected = New Range(Me, 1, 1)
             Active = Selected
-            Shapes = New Shapes(Me)
         End Sub
 
         Friend Function FormatOf(Address As String) As RangeFormat
@@ -337,7 +341,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property CodeName As String
         Public Property Visible As XlSheetVisibility = XlSheetVisibility.xlSheetVisible
         Public ReadOnly Property Tab As New Tab
-        Public ReadOnly Property Shapes As Shapes
+        Public ReadOnly Property Shapes As New Shapes
         Public ReadOnly Property ListObjects As New ItemCollection(Of ListObject)
         Private ReadOnly Charts As New ItemCollection(Of ChartObject)
         Public Function ChartObjects(Optional Index As Object = Nothing) As Object
@@ -351,14 +355,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return Reference.Evaluate(CStr(Name), Book, Me)
             End Get
         End Property
-        ''' <summary>A range of this sheet by address or name, or the range spanning two cells.</summary>
-        Public ReadOnly Property Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
+        ''' <summary>A range of this sheet by address or name.</summary>
+        Public ReadOnly Property Range(Cell1 As Object) As Range
             Get
                 Dim R1 As Range = If(TypeOf Cell1 Is Range, Cell1, Reference.Find(CStr(Cell1), Book, Me))
                 If R1 Is Nothing OrElse R1.Sheet IsNot Me Then Throw Reference.Refused()
-                If Cell2 Is Nothing Then Return R1
-                Dim R2 As Range = Range(Cell2)
-                Return New Range(Me, Math.Min(R1.R1, R2.R1), Math.Min(R1.C1, R2.C1), Math.Max(R1.R2, R2.R2), Math.Max(R1.C2, R2.C2))
+                Return R1
             End Get
         End Property
         Public ReadOnly Property Cells As Range
@@ -406,9 +408,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
         ''' <summary>Pastes what was copied: a picture becomes a shape; copied cells go to the selection.</summary>
         Public Sub Paste(Optional Destination As Object = Nothing)
-            Dim App = Book.Application
-            If App.Clipboard Is Nothing Then Throw Reference.Refused()
-            If TypeOf App.Clipboard Is Range AndAlso Not App.ClipboardPicture Then
+            If Application.Clipboard Is Nothing Then Throw Reference.Refused()
+            If TypeOf Application.Clipboard Is Range AndAlso Not Application.ClipboardPicture Then
                 Dim Target As Range = If(Destination, Selected)
                 Target.PasteSpecial(XlPasteType.xlPasteAll)
             Else
@@ -561,9 +562,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return New Range(Sheet, R1 + CInt(RowOffset), C1 + CInt(ColumnOffset), R2 + CInt(RowOffset), C2 + CInt(ColumnOffset))
             End Get
         End Property
-        Public ReadOnly Property Resize(Optional RowSize As Object = Nothing, Optional ColumnSize As Object = Nothing) As Range
+        Public ReadOnly Property Resize(Optional RowSize As Object = Nothing) As Range
             Get
-                Return New Range(Sheet, R1, C1, If(Omitted(RowSize), R2, R1 + CInt(RowSize) - 1), If(Omitted(ColumnSize), C2, C1 + CInt(ColumnSize) - 1))
+                Return New Range(Sheet, R1, C1, If(Omitted(RowSize), R2, R1 + CInt(RowSize) - 1), C2)
             End Get
         End Property
         ''' <summary>The block around the first cell bounded by empty rows and columns.</summary>
@@ -677,13 +678,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 SetGrid(value)
             End Set
         End Property
-        Public Property Value2 As Object
+        Public ReadOnly Property Value2 As Object
             Get
                 Return Value
             End Get
-            Set(value As Object)
-                Me.Value = value
-            End Set
         End Property
         Public Property Formula As Object
             Get
@@ -724,17 +722,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return If(Value Is Nothing, "", CStr(Value))
         End Function
 
-        ''' <summary>The name that refers to exactly this range; throws when there is none, as Excel does. Setting it adds a workbook name.</summary>
-        Public Property Name As Object
+        ''' <summary>The name that refers to exactly this range; throws when there is none, as Excel does.</summary>
+        Public ReadOnly Property Name As Object
             Get
                 For Each N In Sheet.Book.AllNames
                     If N.Target IsNot Nothing AndAlso N.Target.Sheet Is Sheet AndAlso N.Target.Address = Address Then Return N
                 Next
                 Throw Reference.Refused()
             End Get
-            Set(value As Object)
-                Sheet.Book.Names.Add(CStr(value), Me)
-            End Set
         End Property
 
         ' Formatting, kept by this range's address.
@@ -836,7 +831,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return True
         End Function
         ''' <summary>Deletes this range's whole rows, moving the rows below up.</summary>
-        Public Function Delete(Optional Shift As Object = Nothing) As Object
+        Public Function Delete() As Object
             Sheet.ShiftRows(R1, -(R2 - R1 + 1))
             Return True
         End Function
@@ -855,17 +850,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         Public Function Copy() As Object
-            App.Clipboard = Me : App.ClipboardPicture = False
+            Application.Clipboard = Me : Application.ClipboardPicture = False
             Return True
         End Function
         Public Function CopyPicture(Optional Appearance As XlPictureAppearance = XlPictureAppearance.xlScreen, Optional Format As XlCopyPictureFormat = XlCopyPictureFormat.xlPicture) As Object
-            App.Clipboard = Me : App.ClipboardPicture = True
+            Application.Clipboard = Me : Application.ClipboardPicture = True
             Return True
         End Function
         ''' <summary>Pastes the copied cells here: values only, or formulas and values; Transpose swaps rows and columns.</summary>
         Public Function PasteSpecial(Optional Paste As XlPasteType = XlPasteType.xlPasteAll, Optional Operation As Object = Nothing, Optional SkipBlanks As Object = Nothing, Optional Transpose As Object = Nothing) As Object
-            Dim Source = TryCast(App.Clipboard, Range)
-            If Source Is Nothing OrElse App.ClipboardPicture Then Throw Reference.Refused()
+            Dim Source = TryCast(Application.Clipboard, Range)
+            If Source Is Nothing OrElse Application.ClipboardPicture Then Throw Reference.Refused()
             Dim Swap = Not Omitted(Transpose) AndAlso CBool(Transpose)
             For R = Source.R1 To Source.R2
                 For C = Source.C1 To Source.C2
@@ -913,12 +908,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Friend LocalName As String
         ' The range the name refers to, or Nothing when it refers to a formula (or #REF!).
         Friend Target As Range
-        Private Formula As String = "=#REF!"
 
         Friend Sub New(Book As Workbook, Scope As Worksheet, LocalName As String, RefersTo As Object)
             Me.Book = Book : Me.Scope = Scope : Me.LocalName = LocalName
             Target = If(TryCast(RefersTo, Range), TryCast(Reference.Evaluate(CStr(RefersTo), Book, If(Scope, Book.ActiveWs)), Range))
-            If Target Is Nothing Then Formula = CStr(RefersTo)
         End Sub
 
         ''' <summary>"Sheet1!Local" for a sheet-level name, as Excel shows it.</summary>
@@ -934,12 +927,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public ReadOnly Property Parent As Object
             Get
                 Return If(Scope, CObj(Book))
-            End Get
-        End Property
-        Public ReadOnly Property RefersTo As Object
-            Get
-                If Target Is Nothing Then Return Formula
-                Return "=" & Reference.Quote(Target.Sheet.Name) & "!" & Target.Address
             End Get
         End Property
         ''' <summary>Throws when the name does not refer to a range, as Excel does.</summary>
@@ -980,10 +967,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     ''' <summary>Reading references, names and constants, as Evaluate and Range(...) do.</summary>
     Friend Module Reference
-        ' Excel's error values, as .NET receives them.
+        ' Excel's error values, as .NET receives them: those made here or compared by the add-in.
         Private ReadOnly Errors As New Dictionary(Of Integer, String) From {
-            {-2146826281, "#DIV/0!"}, {-2146826246, "#N/A"}, {-2146826259, "#NAME?"}, {-2146826288, "#NULL!"},
-            {-2146826252, "#NUM!"}, {-2146826265, "#REF!"}, {-2146826273, "#VALUE!"}, {-2146826243, "#SPILL!"}}
+            {-2146826246, "#N/A"}, {-2146826259, "#NAME?"}, {-2146826243, "#SPILL!"}}
         Friend Const ErrName As Integer = -2146826259, ErrNA As Integer = -2146826246
         Friend Const MaxRow As Integer = 1048576, MaxColumn As Integer = 16384
 
@@ -1143,14 +1129,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Class Shapes
         Inherits ItemCollection(Of Shape)
-        Private ReadOnly Sheet As Worksheet
         Private Counter As Integer
-        Friend Sub New(Sheet As Worksheet)
-            Me.Sheet = Sheet
-        End Sub
         Friend Function Add(Kind As String, Type As Integer) As Shape
             Counter += 1
-            Dim Added As New Shape(Sheet, Kind & Counter, Type)
+            Dim Added As New Shape(Kind & Counter, Type)
             List.Add(Added)
             Return Added
         End Function
@@ -1160,17 +1142,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
     End Class
     Public Class Shape
-        Private ReadOnly Sheet As Worksheet
-        Friend Sub New(Sheet As Worksheet, Name As String, Type As Integer)
-            Me.Sheet = Sheet : Me.Name = Name : Me.Type = Type
+        Friend Sub New(Name As String, Type As Integer)
+            Me.Name = Name : Me.Type = Type
         End Sub
         Public Property Name As String
         ''' <summary>Office's MsoShapeType: 1 an AutoShape, 13 a picture.</summary>
         Public ReadOnly Property Type As Integer
         Public ReadOnly Property Fill As New FillFormat
         Public Sub Copy()
-            Sheet.Book.Application.Clipboard = Me
-            Sheet.Book.Application.ClipboardPicture = True
+            Application.Clipboard = Me
+            Application.ClipboardPicture = True
         End Sub
     End Class
     Public Class FillFormat
@@ -1180,11 +1161,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
     End Class
     Public Class ChartObject
-        Friend Sheet As Worksheet
         Public Property Name As String
         Public Function CopyPicture() As Object
-            Sheet.Book.Application.Clipboard = Me
-            Sheet.Book.Application.ClipboardPicture = True
+            Application.Clipboard = Me
+            Application.ClipboardPicture = True
             Return True
         End Function
     End Class

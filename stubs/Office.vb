@@ -174,9 +174,6 @@ Namespace Global.Microsoft.Office.Core
         RibbonControlSizeLarge = 1
     End Enum
     Public Enum MsoFileDialogType
-        msoFileDialogOpen = 1
         msoFileDialogSaveAs = 2
-        msoFileDialogFilePicker = 3
-        msoFileDialogFolderPicker = 4
     End Enum
 End Namespace

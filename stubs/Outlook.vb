@@ -45,12 +45,10 @@ Namespace Global.Microsoft.Office.Interop.Outlook
         Public Property Body As String
         Public Property HTMLBody As String
         Public ReadOnly Property Attachments As New Attachments
-        Public ReadOnly Property Sent As Boolean
         Friend Sub New(App As Application)
             Me.App = App
         End Sub
         Public Sub Send()
-            _Sent = True
             App.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderSentMail).Items.List.Add(Me)
         End Sub
     End Class
@@ -61,18 +59,15 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             MyBase.New(Nothing)
         End Sub
         ''' <summary>Attaches the file at Source, which must exist, as Outlook requires.</summary>
-        Public Function Add(Source As String, Optional Type As Object = Nothing, Optional Position As Object = Nothing, Optional DisplayName As Object = Nothing) As Attachment
+        Public Function Add(Source As String) As Attachment
             If Not IO.File.Exists(Source) Then Throw New IO.FileNotFoundException("Cannot find this file. Verify the path and file name are correct.", Source)
-            Dim A As New Attachment With {.PathName = IO.Path.GetFullPath(Source), .FileName = IO.Path.GetFileName(Source), .DisplayName = If(DisplayName, IO.Path.GetFileName(Source))}
+            Dim A As New Attachment
             List.Add(A)
             Return A
         End Function
     End Class
 
     Public Class Attachment
-        Public Property FileName As String
-        Public Property DisplayName As String
-        Public Property PathName As String
     End Class
 
     Public Enum OlItemType

@@ -3,7 +3,6 @@
 Namespace Global.Microsoft.Office.Tools
     Public Class CustomTaskPane
         Public Property Control As System.Windows.Forms.UserControl
-        Public Property Title As String
         Public Property Window As Object
         Public Property Visible As Boolean
         Public Property Width As Integer
@@ -11,10 +10,10 @@ Namespace Global.Microsoft.Office.Tools
     Public Class CustomTaskPaneCollection
         Inherits List(Of CustomTaskPane)
         ''' <summary>
-        ''' Adds a hidden pane holding Control, titled Title, for the host's Window.
+        ''' Adds a hidden pane holding Control for the host's Window; its Title shows only in Excel's window.
         ''' </summary>
         Public Overloads Function Add(Control As System.Windows.Forms.UserControl, Title As String, Window As Object) As CustomTaskPane
-            Dim Pane As New CustomTaskPane With {.Control = Control, .Title = Title, .Window = Window}
+            Dim Pane As New CustomTaskPane With {.Control = Control, .Window = Window}
             Add(Pane)
             Return Pane
         End Function
@@ -25,7 +24,6 @@ Namespace Global.Microsoft.Office.Tools.Excel
     ''' The VSTO host item for an Excel workbook.
     ''' </summary>
     Public Class Workbook
-        Public Property InnerObject As Global.Microsoft.Office.Interop.Excel.Workbook
     End Class
     Public Class ApplicationFactory
         Private ReadOnly RibbonFactory As New Ribbon.RibbonFactory
@@ -33,7 +31,7 @@ Namespace Global.Microsoft.Office.Tools.Excel
             Return RibbonFactory
         End Function
         Public Function GetVstoObject(Workbook As Global.Microsoft.Office.Interop.Excel.Workbook) As Workbook
-            Return New Workbook With {.InnerObject = Workbook}
+            Return New Workbook
         End Function
     End Class
 End Namespace
@@ -96,10 +94,6 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         End Function
     End Class
     Public Class RibbonControlEventArgs
-        Public ReadOnly Property Control As RibbonControl
-        Public Sub New(Control As RibbonControl)
-            Me.Control = Control
-        End Sub
     End Class
     Public Class RibbonUIEventArgs
     End Class
@@ -137,7 +131,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the group's dialog launcher.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent DialogLauncherClick(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent DialogLauncherClick(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonButton
@@ -147,7 +141,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the button.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent Click(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonGallery
@@ -160,7 +154,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the gallery's SelectedItem.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent Click(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonDropDownItem

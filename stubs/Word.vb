@@ -34,8 +34,9 @@ Namespace Global.Microsoft.Office.Interop.Word
                 D.Close(SaveChanges)
             Next
         End Sub
+        ''' <summary>The Save As dialog, the only one asked for: its Execute saves the active document under the chosen name.</summary>
         Public Function FileDialog(FileDialogType As Office.Core.MsoFileDialogType) As Office.Core.FileDialog
-            Return New Office.Core.FileDialog()
+            Return New Office.Core.FileDialog With {.Action = Sub(Name) ActiveDocument.SaveAs2(Name)}
         End Function
     End Class
 
@@ -72,9 +73,9 @@ Namespace Global.Microsoft.Office.Interop.Word
             MyBase.New(Nothing)
             Me.App = App
         End Sub
-        Public Function Add(Optional Template As Object = Nothing, Optional NewTemplate As Object = Nothing, Optional DocumentType As Object = Nothing, Optional Visible As Object = Nothing) As Document
+        Public Function Add() As Document
             Made += 1
-            Return Adopt(New DocumentClass(App, "Document" & Made, If(Template, "Normal.dotm")))
+            Return Adopt(New DocumentClass(App, "Document" & Made, "Normal.dotm"))
         End Function
         Public Function Open(FileName As String, Optional ConfirmConversions As Object = Nothing, Optional [ReadOnly] As Object = Nothing,
                              Optional AddToRecentFiles As Object = Nothing, Optional PasswordDocument As Object = Nothing, Optional PasswordTemplate As Object = Nothing,
@@ -125,8 +126,8 @@ Namespace Global.Microsoft.Office.Interop.Word
                 Return Range()
             End Get
         End Property
-        Public Function Range(Optional Start As Integer = 0, Optional [End] As Integer = -1) As Word.Range
-            Return New Word.Range(New Span(Me, Start, If([End] < 0, Body.Length, [End])))
+        Public Function Range() As Word.Range
+            Return New Word.Range(New Span(Me, 0, Body.Length))
         End Function
         Public ReadOnly Property StoryRanges As ItemList(Of Word.Range)
             Get
@@ -158,10 +159,10 @@ Namespace Global.Microsoft.Office.Interop.Word
             FilePath = IO.Path.GetFullPath(FileName)
             Format = FileFormat
         End Sub
-        Public Sub ExportAsFixedFormat(OutputFileName As String, ExportFormat As WdExportFormat, Optional OpenAfterExport As Boolean = False, Optional OptimizeFor As WdExportOptimizeFor = WdExportOptimizeFor.wdExportOptimizeForPrint)
+        Public Sub ExportAsFixedFormat(OutputFileName As String, ExportFormat As WdExportFormat, Optional OptimizeFor As WdExportOptimizeFor = WdExportOptimizeFor.wdExportOptimizeForPrint)
             IO.File.WriteAllText(OutputFileName, Body)
         End Sub
-        Public Sub Close(Optional SaveChanges As Object = False, Optional OriginalFormat As Object = Nothing, Optional RouteDocument As Object = Nothing)
+        Public Sub Close(Optional SaveChanges As Object = False)
             If SaveChanges Then Save()
             Application.Documents.List.Remove(Me)
             If Application.Active Is Me Then Application.Active = Application.Documents.List.LastOrDefault
@@ -302,10 +303,6 @@ Namespace Global.Microsoft.Office.Interop.Word
                 [End] = Start + Len(value)
             End Set
         End Property
-        Public Sub InsertAfter(Text As String)
-            Sp.Doc.Replace([End], [End], Text, If(Home, Sp))
-            [End] += Len(Text)
-        End Sub
         Public ReadOnly Property StoryLength As Integer
             Get
                 Return Sp.Doc.Body.Length
@@ -334,12 +331,7 @@ Namespace Global.Microsoft.Office.Interop.Word
         ' Paragraphs end at a carriage return (Chr(13)), as in Word's text.
         Public ReadOnly Property Paragraphs As ItemList(Of Paragraph)
             Get
-                Dim Found As New ItemList(Of Paragraph)(Nothing), At = Start
-                For Each P In Text.Split(ChrW(13))
-                    Found.List.Add(New Paragraph(New Range(New Span(Sp.Doc, At, At + P.Length))))
-                    At += P.Length + 1
-                Next
-                Return Found
+                Return New ItemList(Of Paragraph)(Text.Split(ChrW(13)).Select(Function(P) New Paragraph))
             End Get
         End Property
         Public ReadOnly Property ParentContentControl As ContentControl
@@ -363,9 +355,18 @@ Namespace Global.Microsoft.Office.Interop.Word
             Dim Content = IO.File.ReadAllText(FileName)
             Text = If(Content.Contains(vbNullChar), "", Content)
         End Sub
-        ' Pasting takes the text on the clipboard; with none there, Word refuses as it does.
+        ' Pasting takes what Excel copied, from the clipboard the stand-ins share: a picture (of cells,
+        ' a chart or a shape) as an inline shape, as wide and high as the cells it shows; copied cells
+        ' as their text, a paragraph to a row, a tab between cells. With none there, Word refuses as it does.
         Public Sub Paste()
-            Text = Clipboard()
+            If Excel.Application.Clipboard Is Nothing OrElse Not Excel.Application.ClipboardPicture Then
+                Text = Clipboard()
+                Return
+            End If
+            Text = ChrW(1)
+            Dim Shape As New InlineShape, Cells = TryCast(Excel.Application.Clipboard, Excel.Range)
+            If Cells IsNot Nothing Then Shape.Width = (Cells.C2 - Cells.C1 + 1) * 48 : Shape.Height = (Cells.R2 - Cells.R1 + 1) * 15
+            Shape.Sp = Sp.Doc.Register(Shape, Start, Start + 1)
         End Sub
         Public Sub PasteAndFormat(Type As WdRecoveryType)
             Text = Clipboard()
@@ -374,18 +375,14 @@ Namespace Global.Microsoft.Office.Interop.Word
             Text = Clipboard()
             Dim T As New Table
             T.Sp = Sp.Doc.Register(T, Start, [End])
-            For Each Line In Text.TrimEnd(ChrW(13), ChrW(10)).Split(ChrW(10))
+            For Each Line In Text.Split(ChrW(13))
                 T.Rows.List.Add(New Row)
             Next
         End Sub
         Private Shared Function Clipboard() As String
-            Dim Text As String = Nothing
-            Try
-                Text = System.Windows.Forms.Clipboard.GetText()
-            Catch
-            End Try
-            If String.IsNullOrEmpty(Text) Then Throw New System.Runtime.InteropServices.COMException("This method or property is not available because the Clipboard is empty or not valid.")
-            Return Text
+            Dim Cells = TryCast(Excel.Application.Clipboard, Excel.Range)
+            If Cells Is Nothing OrElse Excel.Application.ClipboardPicture Then Throw New System.Runtime.InteropServices.COMException("This method or property is not available because the Clipboard is empty or not valid.")
+            Return String.Join(ChrW(13), From Row As Excel.Range In Cells.Rows Select String.Join(vbTab, From C As Excel.Range In Row.Cells Select C.Text))
         End Function
     End Class
 
@@ -448,11 +445,7 @@ Namespace Global.Microsoft.Office.Interop.Word
     End Class
 
     Public Class Paragraph
-        Public ReadOnly Property Range As Range
         Public Property KeepTogether As Integer
-        Friend Sub New(Range As Range)
-            Me.Range = Range
-        End Sub
     End Class
 
     Public Class ContentControls
@@ -490,7 +483,6 @@ Namespace Global.Microsoft.Office.Interop.Word
         Public Property AllowInsertDeleteSection As Boolean
         Public Property Appearance As WdContentControlAppearance
         Public Property Color As Integer
-        Public ReadOnly Property PlaceholderText As String
         Friend Sub New()
             Made += 1
             ID = CStr(Made)
@@ -525,8 +517,8 @@ Namespace Global.Microsoft.Office.Interop.Word
                 Return New ItemList(Of RepeatingSectionItem)(Sp.Doc.Spans.Where(Function(X) X.Parent Is Sp).OrderBy(Function(X) X.Start).Select(Function(X) X.Item).OfType(Of RepeatingSectionItem))
             End Get
         End Property
+        ''' <summary>The placeholder shows only in Word's window, which there is none of here.</summary>
         Public Sub SetPlaceholderText(Optional BuildingBlock As Object = Nothing, Optional Range As Object = Nothing, Optional Text As String = "")
-            _PlaceholderText = Text
         End Sub
         Public Sub Delete(Optional DeleteContents As Boolean = False)
             Sp.Delete(DeleteContents)
@@ -562,11 +554,6 @@ Namespace Global.Microsoft.Office.Interop.Word
     Public Class Table
         Friend Sp As Span
         Public ReadOnly Property Rows As New Rows
-        Public ReadOnly Property Range As Range
-            Get
-                Return Sp.Range
-            End Get
-        End Property
         ''' <summary>Fitting is layout, which plain text has none of.</summary>
         Public Sub AutoFitBehavior(Behavior As WdAutoFitBehavior)
         End Sub
@@ -595,8 +582,8 @@ Namespace Global.Microsoft.Office.Interop.Word
             Me.Rng = Rng
         End Sub
         ''' <summary>Puts the picture, one character (Chr(1)) as in Word's text, at the start of the range, sized from the image (points).</summary>
-        Public Function AddPicture(FileName As String, Optional LinkToFile As Object = False, Optional SaveWithDocument As Object = True, Optional Range As Object = Nothing) As InlineShape
-            Dim R As Range = If(Range, Rng)
+        Public Function AddPicture(FileName As String, Optional LinkToFile As Object = False, Optional SaveWithDocument As Object = True) As InlineShape
+            Dim R As Range = Rng
             Dim Shape As New InlineShape
             Using Picture = System.Drawing.Image.FromFile(FileName)
                 Shape.Width = Picture.Width * 72 / Picture.HorizontalResolution
@@ -645,8 +632,6 @@ Namespace Global.Microsoft.Office.Interop.Word
         wdContentControlRepeatingSection = 9
     End Enum
     Public Enum WdContentControlAppearance
-        wdContentControlBoundingBox = 0
-        wdContentControlTags = 1
         wdContentControlHidden = 2
     End Enum
     Public Enum WdUnderline
@@ -655,6 +640,8 @@ Namespace Global.Microsoft.Office.Interop.Word
     End Enum
     Public Enum WdColorIndex
         wdAuto = 0
+        wdNoHighlight = 0
+        wdByAuthor = -1
         wdBlack = 1
         wdBlue = 2
         wdTurquoise = 3
@@ -674,7 +661,6 @@ Namespace Global.Microsoft.Office.Interop.Word
     End Enum
     Public Enum WdWindowState
         wdWindowStateNormal = 0
-        wdWindowStateMaximize = 1
         wdWindowStateMinimize = 2
     End Enum
     Public Enum WdSaveFormat
@@ -691,11 +677,9 @@ Namespace Global.Microsoft.Office.Interop.Word
         wdFormatPlainText = 22
     End Enum
     Public Enum WdParagraphAlignment
-        wdAlignParagraphLeft = 0
         wdAlignParagraphCenter = 1
     End Enum
     Public Enum WdRowAlignment
-        wdAlignRowLeft = 0
         wdAlignRowCenter = 1
     End Enum
     Public Enum WdAutoFitBehavior
