@@ -3,6 +3,7 @@
 ''' panes, its ribbon, and Globals.
 ''' </summary>
 Partial Public Class ThisAddIn
+    Inherits Microsoft.Office.Tools.AddInBase
 
     Friend WithEvents Application As Microsoft.Office.Interop.Excel.Application
     Friend ReadOnly CustomTaskPanes As New Microsoft.Office.Tools.CustomTaskPaneCollection
@@ -20,7 +21,7 @@ Partial Public Class ThisAddIn
     ''' <summary>
     ''' The ribbons the host shows for the add-in; each is then found through Globals.Ribbons.
     ''' </summary>
-    Public Function CreateRibbonObjects() As Microsoft.Office.Tools.Ribbon.RibbonBase()
+    Protected Overrides Function CreateRibbonObjects() As Microsoft.Office.Tools.Ribbon.RibbonBase()
         Return {New rbn_Main}
     End Function
 

@@ -6,6 +6,13 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Public Class ThisAddIn
 
     ''' <summary>
+    ''' A workbook already active when the add-in loads is taken up as one activated afterwards.
+    ''' </summary>
+    Private Sub ThisAddIn_Startup() Handles Me.Startup
+        If Application.ActiveWorkbook IsNot Nothing Then Application_WorkbookActivate(Application.ActiveWorkbook)
+    End Sub
+
+    ''' <summary>
     ''' An Evrinix workbook becomes wbEvrinix with its configuration sheets; the ribbon's groups
     ''' follow every workbook.
     ''' </summary>
@@ -18,22 +25,24 @@ Public Class ThisAddIn
     End Sub
 
     ''' <summary>
-    ''' The pane the sheet had open is hidden and recorded, and shown again when the sheet returns.
+    ''' The pane an Evrinix workbook's sheet had open is hidden and recorded, and shown again when
+    ''' the sheet returns; other workbooks' sheets keep their panes.
     ''' </summary>
     Private Sub Application_SheetDeactivate(Sh As Object) Handles Application.SheetDeactivate
+        If Sh.Parent IsNot wbEvrinix Then Return
         For Each Pane In CustomTaskPanes
             If Pane.Visible Then Pane_Control.Unload(Pane.Control, Sh)
         Next
     End Sub
 
     Private Sub Application_SheetActivate(Sh As Object) Handles Application.SheetActivate
-        If PanesUnloaded_OnSheetDeactivate.ContainsKey(Sh) Then Pane_Control.Load(PanesUnloaded_OnSheetDeactivate(Sh))
+        If Sh.Parent Is wbEvrinix AndAlso PanesUnloaded_OnSheetDeactivate.ContainsKey(Sh) Then Pane_Control.Load(PanesUnloaded_OnSheetDeactivate(Sh))
     End Sub
 
     ''' <summary>
     ''' What other add-ins reach through the host's COMAddIns under this add-in's name.
     ''' </summary>
-    Public Function RequestComAddInAutomationService() As Object
+    Protected Overrides Function RequestComAddInAutomationService() As Object
         Return New AddInUtilities
     End Function
 

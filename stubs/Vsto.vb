@@ -1,6 +1,38 @@
-' Stand-in for the VSTO runtime (Microsoft.Office.Tools): ribbon classes, task panes and the
-' host-item workbook, enough for the add-in to load and its ribbon buttons to be clicked.
+' Stand-in for the VSTO runtime (Microsoft.Office.Tools): the add-in's base, ribbon classes, task
+' panes and the host-item workbook, enough for the add-in to load and its ribbon buttons to be clicked.
 Namespace Global.Microsoft.Office.Tools
+    ''' <summary>
+    ''' What the VSTO runtime calls on a loaded add-in: its ribbons, the object it exposes to other
+    ''' add-ins, and its start.
+    ''' </summary>
+    Public Interface IAddInExtension
+        Function CreateRibbonObjects() As Ribbon.RibbonBase()
+        Function RequestComAddInAutomationService() As Object
+        Sub OnStartup()
+    End Interface
+    ''' <summary>
+    ''' The base of an add-in's ThisAddIn: the runtime reaches the add-in's overrides through
+    ''' IAddInExtension, and OnStartup raises Startup.
+    ''' </summary>
+    Public MustInherit Class AddInBase
+        Implements IAddInExtension
+        Public Event Startup As EventHandler
+        Protected Overridable Function CreateRibbonObjects() As Ribbon.RibbonBase()
+            Return {}
+        End Function
+        Protected Overridable Function RequestComAddInAutomationService() As Object
+            Return Nothing
+        End Function
+        Private Function CreateRibbonObjects1() As Ribbon.RibbonBase() Implements IAddInExtension.CreateRibbonObjects
+            Return CreateRibbonObjects()
+        End Function
+        Private Function RequestComAddInAutomationService1() As Object Implements IAddInExtension.RequestComAddInAutomationService
+            Return RequestComAddInAutomationService()
+        End Function
+        Private Sub OnStartup() Implements IAddInExtension.OnStartup
+            RaiseEvent Startup(Me, EventArgs.Empty)
+        End Sub
+    End Class
     Public Class CustomTaskPane
         Public Property Control As System.Windows.Forms.UserControl
         Public Property Window As Object

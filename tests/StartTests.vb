@@ -2,14 +2,15 @@ Imports Xunit
 Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' The start, as the host example does it: ThisAddIn on Excel's Application, the ribbon through
-''' Globals, and the object other add-ins reach through COMAddIns.
+''' The start, as the host example does it: ThisAddIn on Excel's Application, reached through
+''' IAddInExtension as the VSTO runtime does; the ribbon through Globals, and the object other
+''' add-ins reach through COMAddIns.
 ''' </summary>
 Public Class StartTests
     <Fact>
     Public Sub AnotherAddInShapesTheCustomGroupThroughComAddIns()
         Dim App As New Excel.Application()
-        Dim AddIn As New ZenviNix.ThisAddIn(App)
+        Dim AddIn As Microsoft.Office.Tools.IAddInExtension = New ZenviNix.ThisAddIn(App)
         App.COMAddIns.Add("ZenviNix", AddIn.RequestComAddInAutomationService())
         AddIn.CreateRibbonObjects()
         Dim Ribbon = ZenviNix.Globals.Ribbons.rbn_Main
