@@ -1,9 +1,40 @@
-' Stand-in for the VSTO runtime (Microsoft.Office.Tools): ribbon classes, task panes and the
-' host-item workbook, enough for the add-in to load and its ribbon buttons to be clicked.
+' Stand-in for the VSTO runtime (Microsoft.Office.Tools): the add-in's base, ribbon classes, task
+' panes and the host-item workbook, enough for the add-in to load and its ribbon buttons to be clicked.
 Namespace Global.Microsoft.Office.Tools
+    ''' <summary>
+    ''' What the VSTO runtime calls on a loaded add-in: its ribbons, the object it exposes to other
+    ''' add-ins, and its start.
+    ''' </summary>
+    Public Interface IAddInExtension
+        Function CreateRibbonObjects() As Ribbon.RibbonBase()
+        Function RequestComAddInAutomationService() As Object
+        Sub OnStartup()
+    End Interface
+    ''' <summary>
+    ''' The base of an add-in's ThisAddIn: the runtime reaches the add-in's overrides through
+    ''' IAddInExtension, and OnStartup raises Startup.
+    ''' </summary>
+    Public MustInherit Class AddInBase
+        Implements IAddInExtension
+        Public Event Startup As EventHandler
+        Protected Overridable Function CreateRibbonObjects() As Ribbon.RibbonBase()
+            Return {}
+        End Function
+        Protected Overridable Function RequestComAddInAutomationService() As Object
+            Return Nothing
+        End Function
+        Private Function CreateRibbonObjects1() As Ribbon.RibbonBase() Implements IAddInExtension.CreateRibbonObjects
+            Return CreateRibbonObjects()
+        End Function
+        Private Function RequestComAddInAutomationService1() As Object Implements IAddInExtension.RequestComAddInAutomationService
+            Return RequestComAddInAutomationService()
+        End Function
+        Private Sub OnStartup() Implements IAddInExtension.OnStartup
+            RaiseEvent Startup(Me, EventArgs.Empty)
+        End Sub
+    End Class
     Public Class CustomTaskPane
         Public Property Control As System.Windows.Forms.UserControl
-        Public Property Title As String
         Public Property Window As Object
         Public Property Visible As Boolean
         Public Property Width As Integer
@@ -11,10 +42,10 @@ Namespace Global.Microsoft.Office.Tools
     Public Class CustomTaskPaneCollection
         Inherits List(Of CustomTaskPane)
         ''' <summary>
-        ''' Adds a hidden pane holding Control, titled Title, for the host's Window.
+        ''' Adds a hidden pane holding Control for the host's Window; its Title shows only in Excel's window.
         ''' </summary>
         Public Overloads Function Add(Control As System.Windows.Forms.UserControl, Title As String, Window As Object) As CustomTaskPane
-            Dim Pane As New CustomTaskPane With {.Control = Control, .Title = Title, .Window = Window}
+            Dim Pane As New CustomTaskPane With {.Control = Control, .Window = Window}
             Add(Pane)
             Return Pane
         End Function
@@ -25,7 +56,6 @@ Namespace Global.Microsoft.Office.Tools.Excel
     ''' The VSTO host item for an Excel workbook.
     ''' </summary>
     Public Class Workbook
-        Public Property InnerObject As Global.Microsoft.Office.Interop.Excel.Workbook
     End Class
     Public Class ApplicationFactory
         Private ReadOnly RibbonFactory As New Ribbon.RibbonFactory
@@ -33,7 +63,7 @@ Namespace Global.Microsoft.Office.Tools.Excel
             Return RibbonFactory
         End Function
         Public Function GetVstoObject(Workbook As Global.Microsoft.Office.Interop.Excel.Workbook) As Workbook
-            Return New Workbook With {.InnerObject = Workbook}
+            Return New Workbook
         End Function
     End Class
 End Namespace
@@ -96,10 +126,6 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         End Function
     End Class
     Public Class RibbonControlEventArgs
-        Public ReadOnly Property Control As RibbonControl
-        Public Sub New(Control As RibbonControl)
-            Me.Control = Control
-        End Sub
     End Class
     Public Class RibbonUIEventArgs
     End Class
@@ -137,7 +163,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the group's dialog launcher.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent DialogLauncherClick(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent DialogLauncherClick(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonButton
@@ -147,7 +173,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the button.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent Click(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonGallery
@@ -160,7 +186,7 @@ Namespace Global.Microsoft.Office.Tools.Ribbon
         ''' The host's part: a click on the gallery's SelectedItem.
         ''' </summary>
         Public Sub PerformClick()
-            RaiseEvent Click(Me, New RibbonControlEventArgs(Me))
+            RaiseEvent Click(Me, New RibbonControlEventArgs)
         End Sub
     End Class
     Public Class RibbonDropDownItem
