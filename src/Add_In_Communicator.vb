@@ -37,7 +37,7 @@ Public Class AddInUtilities
         Pane_Control.Load(Pane_Control.sidepanel_ActionManagement)
         Try
             CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).PointToSelection(row_GetNextEmpty(wsTagActions))
-            CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).Initialize_ActionQuickRegistration(TargetWordDoc)
+            If TargetWordDoc IsNot Nothing Then CType(Pane_Control.sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).Initialize_ActionQuickRegistration(TargetWordDoc)
         Catch ex As Exception
             MsgBox("Cannot load sidepanel while worksheet is being edited by user.", Microsoft.VisualBasic.MsgBoxStyle.Information, "Docmo")
             Pane_Control.Unload(Pane_Control.sidepanel_ActionManagement, Nothing)

@@ -30,9 +30,8 @@ Public Class rbn_Main
         group_NotAEvrinixWorkbook.Visible = Not EvrinixEnabled
 
         group_Administration.Visible = EvrinixEnabled
-        ' group_Custom is hidden on every pass, whatever the workbook status. Anything that shows
-        ' it is undone by the next call.
-        group_Custom.Visible = False
+        ' group_Custom stays while another add-in has it set up (CustomRibbonGroup_Initialize).
+        group_Custom.Visible = EvrinixEnabled And CustomAddinAssemblyName <> ""
         group_Configure.Visible = EvrinixEnabled
         group_Generation.Visible = EvrinixEnabled
         group_Integration.Visible = EvrinixEnabled And isDevMode

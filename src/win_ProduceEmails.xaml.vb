@@ -67,7 +67,7 @@ Public Class win_ProduceEmails
             ' Dispatcher.Invoke on the UI thread runs at once, so required emails are selected and
             ' population starts before the dialog is shown.
             If OnlyRequired Then Me.Dispatcher.Invoke(Sub()
-                                                          btnToggleEmails_Click(btnToggleEmails, New RoutedEventArgs)
+                                                          For Each itm As EmailItem In lbEmails.Items : itm.Selected = itm.IsRequired : Next
                                                           btnPopulate_Click(btnPopulate, New RoutedEventArgs)
                                                       End Sub)
             ' The constructor blocks here until the dialog closes.
