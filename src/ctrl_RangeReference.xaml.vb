@@ -474,13 +474,32 @@ Public Class ctrl_RangeReference
             opfd.FilterIndex = 1
             opfd.RestoreDirectory = True
             If opfd.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-                ' Only the displayed value changes here. No cell write is queued by this handler.
+                ' The focus is on this button, so the browsed path is written as a typed one is.
                 Dim strPicPath As String = opfd.FileName
                 ''Update Value/Formula...
-                RangeValue = strPicPath
+                SetRangeValue_FromUser(strPicPath)
                 RangeFormula = Nothing
             End If
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' A value the user steps to with the slider is written as a typed one is; one coerced into a
+    ''' new range, or read from the cell, is not (the mouse is captured only while the user moves it).
+    ''' </summary>
+    Private Sub sldr_Number_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sldr_Number.ValueChanged
+        If sldr_Number.IsMouseCaptureWithin Then SetRangeValue_FromUser(e.NewValue)
+    End Sub
+
+    ''' <summary>
+    ''' A value the user sets outside the text box is shown with IgnoreFocusOnUpdate on, so
+    ''' tb_Input_TextChanged queues its write and records it, whatever has the focus.
+    ''' </summary>
+    Private Sub SetRangeValue_FromUser(value As String)
+        Dim ignoreFocusAtTime As Boolean = Me.IgnoreFocusOnUpdate
+        Me.IgnoreFocusOnUpdate = True
+        Me.RangeValue = value
+        Me.IgnoreFocusOnUpdate = ignoreFocusAtTime
     End Sub
 
     Private Sub btn_OpenSelectionPane_Click(sender As Object, e As RoutedEventArgs) Handles btn_OpenSelectionPane.Click

@@ -200,10 +200,11 @@ Public Class uc_ActionManagement
                 ctrl_Detail.NumericRangeLargeStep = 2
             Case "Highlight"
                 DetailControlType = "ComboSelect"
-                ctrl_Detail.Options = Colors
+                ' A fresh list, so the options are rebuilt from this row's cell.
+                ctrl_Detail.Options = Colors.ToList
             Case "Style"
                 DetailControlType = "ComboSelect"
-                ctrl_Detail.Options = Styles
+                ctrl_Detail.Options = Styles.ToList
             Case "Range Image"
                 DetailControlType = "Text"
             Case "File Image"

@@ -143,6 +143,8 @@ Public Class uc_WorkbookConfiguration
         ' The status texts are refreshed after the sheet exists, so they can show its new state.
         NotifyAllProperties()
         FindEvrinixWorksheetsInNewWorkbook()
+        ' Activating the new sheet hid every pane (SheetDeactivate): this one is shown again.
+        Pane_Control.Load(Pane_Control.sidepanel_WorkbookConfiguration)
     End Sub
 
     Private Function BuildSheet(strName As String) As Excel.Worksheet
@@ -426,6 +428,7 @@ Public Class uc_WorkbookConfiguration
     End Sub
     Private Sub btn_Automated_Click(sender As Object, e As RoutedEventArgs) Handles btn_Automated.Click
         AutomatedWorkbookConfiguration()
+        Pane_Control.Load(Pane_Control.sidepanel_WorkbookConfiguration)
     End Sub
 
 
