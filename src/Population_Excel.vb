@@ -43,11 +43,11 @@ Module Population_Excel
                 Throw New Exception("Action not relevant for Excel templates: " & A.ActionType)
             Case "range", "range image"
                 InsertImageFromRange()
-            Case "image", "file image"
+            Case "image", "file image", "asset image"
                 InsertImageFromFile()
             Case "content", "document content"
                 InsertFileContent()
-            Case "chart", "shape"
+            Case "chart", "shape", "chart image", "shape image"
                 InsertChart()
             Case "image max width"
                 Throw New Exception("Action not supported for Excel templates: " & A.ActionType)

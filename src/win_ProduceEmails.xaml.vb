@@ -222,7 +222,7 @@ Public Class win_ProduceEmails
         End If
     End Sub
 
-    Private Sub GenerateSelectedEmails() Handles BGWorker.DoWork
+    Private Sub GenerateSelectedEmails(sender As Object, Args As DoWorkEventArgs) Handles BGWorker.DoWork
         BGWorker.ReportProgress(2000, New Progress("Initializing...", ""))
         Try
             OApp = New OutlookApp()
@@ -259,7 +259,7 @@ Public Class win_ProduceEmails
                     LogProduction2021(EIT.Title, GrossExecutions, BatchIndex_RepeatingSection)
                     ' Checked only after a batch has been sent, so cancelling lets the current
                     ' email finish; Exit For also leaves the batch loop.
-                    If BGWorker.CancellationPending Then Exit For
+                    If BGWorker.CancellationPending Then Args.Cancel = True : Exit For
                 Loop Until BatchIndex_Template = BatchCount
             Next
 
@@ -268,6 +268,8 @@ Public Class win_ProduceEmails
             BGWorker.ReportProgress(100000, New Progress("Aborted", ""))
             AddLog("Error encountered while initializing email production.", If(isDevMode, ex.Message, ""), False)
         Finally
+            ' Word, started for a template body, is quit here; Outlook stays.
+            If WApp IsNot Nothing Then WApp.Dispose() : WApp = Nothing
         End Try
     End Sub
 

@@ -349,7 +349,7 @@ Public Class win_Generate
         End If
     End Sub
 
-    Private Sub GenerateSelectedFiles() Handles BGWorker.DoWork
+    Private Sub GenerateSelectedFiles(sender As Object, e As DoWorkEventArgs) Handles BGWorker.DoWork
         ' Progress values are thousandths of a percent, since UpdateProgress divides by 1000. This
         ' first step adds 2%, and the files share the remaining 98000.
         BGWorker.ReportProgress(2000, New Progress("Initializing...", ""))
@@ -466,7 +466,7 @@ Public Class win_Generate
 
                         ' Cancellation is checked only after a full pass and leaves every
                         ' remaining file and batch unprocessed.
-                        If BGWorker.CancellationPending Then Exit For
+                        If BGWorker.CancellationPending Then e.Cancel = True : Exit For
 
                     Loop Until Action.BatchIndex_Template = BatchCount
                 Next
