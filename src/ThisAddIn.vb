@@ -40,6 +40,29 @@ Public Class ThisAddIn
     End Sub
 
     ''' <summary>
+    ''' A double-click below the header row of the Files or Actions sheet opens that sheet's pane at
+    ''' the row, in place of Excel's in-cell edit; other cells keep Excel's own double-click.
+    ''' </summary>
+    Private Sub Application_SheetBeforeDoubleClick(Sh As Object, Target As Excel.Range, ByRef Cancel As Boolean) Handles Application.SheetBeforeDoubleClick
+        Dim Pane As Object
+        If Sh Is wsFiles AndAlso Target.Row > wsFiles.Range("fTitle").Row Then
+            Pane = sidepanel_FileManagement
+        ElseIf Sh Is wsTagActions AndAlso Target.Row > wsTagActions.Range("aTagID").Row Then
+            Pane = sidepanel_ActionManagement
+        Else
+            Return
+        End If
+        Cancel = True
+        Pane_Control.Load(Pane)
+        Try
+            Pane.ElementHost1.Child.PointToSelection(Target.Row)
+        Catch ex As Exception
+            MsgBox("Cannot load sidepanel while worksheet is being edited by user.", MsgBoxStyle.Information, "Evrinix")
+            Pane_Control.Unload(Pane, Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' What other add-ins reach through the host's COMAddIns under this add-in's name.
     ''' </summary>
     Protected Overrides Function RequestComAddInAutomationService() As Object

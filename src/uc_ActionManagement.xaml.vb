@@ -409,10 +409,9 @@ Public Class uc_ActionManagement
     End Sub
 
     Private Sub LoadUIFromAction(ByVal ai As Action)
-        ' The stored action type must be listed in lstActionInfo, whatever its case. The selected
-        ' key uses the listed spelling.
-        Dim actionInfo = lstActionInfo.Where(Function(x) x.Type.ToUpper() = ai.ActionType.ToUpper()).FirstOrDefault
-        ctrl_Action.SetSelectedKeys(New List(Of String) From {actionInfo.Type})
+        ' The type box is rebuilt from the restored cell, as when a row is pointed at, so an empty
+        ' cell leaves it empty.
+        ctrl_Action.SetSelectedKeys(Nothing)
         PopulateDetailUserControl(ai.ActionType)
         SetSelectedBehavior(ai.ActionType)
     End Sub

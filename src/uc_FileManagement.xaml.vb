@@ -126,6 +126,9 @@ Public Class uc_FileManagement
             End If
 
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FileLocation"))
+            ' The file panel and the chooser follow the location, an undone one included.
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FileDetails_Visibility"))
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("ChooseFile_Visibility"))
 
 
         End Set

@@ -9,6 +9,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Event WorkbookActivate(Wb As Workbook)
         Public Event SheetActivate(Sh As Object)
         Public Event SheetDeactivate(Sh As Object)
+        Public Event SheetBeforeDoubleClick(Sh As Object, Target As Range, ByRef Cancel As Boolean)
 
         Friend ActiveBook As Workbook
         ' The copied range, shape or chart, and whether it was copied as a picture: one clipboard
