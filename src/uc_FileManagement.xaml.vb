@@ -193,10 +193,8 @@ Public Class uc_FileManagement
 
     Private Sub ChooseFile(strChosenFilePath As String)
 
+        ' The FileLocation setter also refreshes the file panel and the chooser.
         FileLocation = strChosenFilePath
-
-        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FileDetails_Visibility"))
-        RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("ChooseFile_Visibility"))
 
         Dim ext As String = IO.Path.GetExtension(strChosenFilePath)
         SetSelectedActionsFromFileExtension(ext)
