@@ -44,7 +44,7 @@ Public Class ThisAddIn
     ''' the row, in place of Excel's in-cell edit; other cells keep Excel's own double-click.
     ''' </summary>
     Private Sub Application_SheetBeforeDoubleClick(Sh As Object, Target As Excel.Range, ByRef Cancel As Boolean) Handles Application.SheetBeforeDoubleClick
-        Dim Pane As Object
+        Dim Pane As UserControl
         If Sh Is wsFiles AndAlso Target.Row > wsFiles.Range("fTitle").Row Then
             Pane = sidepanel_FileManagement
         ElseIf Sh Is wsTagActions AndAlso Target.Row > wsTagActions.Range("aTagID").Row Then
@@ -55,7 +55,11 @@ Public Class ThisAddIn
         Cancel = True
         Pane_Control.Load(Pane)
         Try
-            Pane.ElementHost1.Child.PointToSelection(Target.Row)
+            If Pane Is sidepanel_FileManagement Then
+                DirectCast(sidepanel_FileManagement.ElementHost1.Child, uc_FileManagement).PointToSelection(Target.Row)
+            Else
+                DirectCast(sidepanel_ActionManagement.ElementHost1.Child, uc_ActionManagement).PointToSelection(Target.Row)
+            End If
         Catch ex As Exception
             MsgBox("Cannot load sidepanel while worksheet is being edited by user.", MsgBoxStyle.Information, "Evrinix")
             Pane_Control.Unload(Pane, Nothing)

@@ -377,7 +377,7 @@ Public Class ctrl_RangeReference
                 ' Split takes only the first character of MultiSelectOptionSeparator. The join in
                 ' OnOptionSelectionUpdated uses the whole string.
                 currentOptions = RangeSource.Value.ToString.Split(New Char() {Me.MultiSelectOptionSeparator}, StringSplitOptions.RemoveEmptyEntries).ToList
-            ElseIf ControlType = "ComboSelect" OrElse ControlType = "RadioSelect" Then
+            ElseIf ControlType = "ComboSelect" OrElse ControlType = "ShapeSelect" OrElse ControlType = "RadioSelect" Then
                 currentOptions.Add(RangeSource.Value.ToString)
             End If
 
@@ -392,7 +392,7 @@ Public Class ctrl_RangeReference
         Next
         ' Setting SelectedItem raises Option_SelectionChanged. That clears RangeFormula and queues
         ' a write of the same option name back to the cell.
-        If ControlType = "ComboSelect" Then
+        If ControlType = "ComboSelect" OrElse ControlType = "ShapeSelect" Then
             Dim selected = SelectionOptions.FirstOrDefault(Function(x) x.IsSelected)
             If Not selected Is Nothing Then
                 Me.cbOptions.SelectedItem = selected
