@@ -47,8 +47,10 @@ Module Population_Excel
                 InsertImageFromFile()
             Case "content", "document content"
                 InsertFileContent()
-            Case "chart", "shape", "chart image", "shape image"
+            Case "chart", "chart image"
                 InsertChart()
+            Case "shape", "shape image"
+                InsertShape()
             Case "image max width"
                 Throw New Exception("Action not supported for Excel templates: " & A.ActionType)
             Case "table", "list"
@@ -187,6 +189,22 @@ Module Population_Excel
             rngTag.Parent.paste()
         Catch ex As Exception
             Throw New Exception("Error pasting image from range: " & Ac.DetailText.Trim)
+        End Try
+    End Sub
+    Private Sub InsertShape()
+        For Each wsTemplate As Excel.Worksheet In wbEvrinix.Worksheets
+            Try
+                wsTemplate.Shapes.Item(Ac.DetailText.Trim).Copy()
+                Exit For
+            Catch ex As Exception
+            End Try
+        Next
+
+        Try
+            System.Threading.Thread.Sleep(300)
+            rngTag.Parent.paste()
+        Catch ex As Exception
+            Throw New Exception("Error pasting image from shape: " & Ac.DetailText.Trim)
         End Try
     End Sub
 

@@ -84,10 +84,7 @@ Public Class win_Generate
             lbDocuments_Fill()
             If OnlyRequired Then
                 Me.Dispatcher.Invoke(Sub()
-                                         ' With exactly one item, lbDocuments_Fill has already
-                                         ' selected it and the button reads "Clear". Toggling
-                                         ' would deselect it, so the toggle is skipped.
-                                         If Not lbDocuments.Items.Count = 1 Then btnToggleDocuments_Click(btnToggleDocuments, New RoutedEventArgs())
+                                         For Each FI As FileItem In lbDocuments.Items : FI.Selected = FI.IsRequired : Next
                                          SelectDefaultTemplateFile()
                                          btnPopulate_Click(btnPopulate, New RoutedEventArgs())
                                      End Sub)
