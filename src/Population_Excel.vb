@@ -50,7 +50,7 @@ Module Population_Excel
             Case "chart", "chart image"
                 InsertChart()
             Case "shape", "shape image"
-                InsertShape()
+                InsertChart(IsShape:=True)
             Case "image max width"
                 Throw New Exception("Action not supported for Excel templates: " & A.ActionType)
             Case "table", "list"
@@ -175,10 +175,10 @@ Module Population_Excel
             Throw New Exception("Error pasting image from range: " & Ac.DetailText.Trim)
         End Try
     End Sub
-    Private Sub InsertChart()
+    Private Sub InsertChart(Optional IsShape As Boolean = False)
         For Each wsTemplate As Excel.Worksheet In wbEvrinix.Worksheets
             Try
-                wsTemplate.ChartObjects(Ac.DetailText.Trim).CopyPicture()
+                If IsShape Then wsTemplate.Shapes.Item(Ac.DetailText.Trim).Copy() Else wsTemplate.ChartObjects(Ac.DetailText.Trim).CopyPicture()
                 Exit For
             Catch ex As Exception
             End Try
@@ -189,22 +189,6 @@ Module Population_Excel
             rngTag.Parent.paste()
         Catch ex As Exception
             Throw New Exception("Error pasting image from range: " & Ac.DetailText.Trim)
-        End Try
-    End Sub
-    Private Sub InsertShape()
-        For Each wsTemplate As Excel.Worksheet In wbEvrinix.Worksheets
-            Try
-                wsTemplate.Shapes.Item(Ac.DetailText.Trim).Copy()
-                Exit For
-            Catch ex As Exception
-            End Try
-        Next
-
-        Try
-            System.Threading.Thread.Sleep(300)
-            rngTag.Parent.paste()
-        Catch ex As Exception
-            Throw New Exception("Error pasting image from shape: " & Ac.DetailText.Trim)
         End Try
     End Sub
 
