@@ -47,7 +47,7 @@ Module ActOnTagsIn_String
             End If
 
         Catch ex As Exception
-            S = S.Replace(A.TagID, "Error Executing Action Detail")
+            S = S.Replace("<" & A.TagID & ">", "Error Executing Action Detail")
         End Try
 
         Return S

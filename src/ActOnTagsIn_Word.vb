@@ -101,17 +101,18 @@ Public Class ActOnTagsIn_Word
         If Not IsOn() Then Exit Sub
         'Need to get rid of any/all related objects options such as possible images, tables, tags
         Try
-            For Each cc As Microsoft.Office.Interop.Word.ContentControl In ccTag.Range.ContentControls
+            'Each collection is copied to a list first: deleting from Word's live collection while looping over it skips items.
+            For Each cc As Microsoft.Office.Interop.Word.ContentControl In ccTag.Range.ContentControls.OfType(Of Microsoft.Office.Interop.Word.ContentControl).ToList
                 cc.LockContentControl = False
                 cc.Delete(False)
             Next
-            For Each f As Microsoft.Office.Interop.Word.Field In ccTag.Range.Fields
+            For Each f As Microsoft.Office.Interop.Word.Field In ccTag.Range.Fields.OfType(Of Microsoft.Office.Interop.Word.Field).ToList
                 f.Delete()
             Next
-            For Each ils As Microsoft.Office.Interop.Word.InlineShape In ccTag.Range.InlineShapes
+            For Each ils As Microsoft.Office.Interop.Word.InlineShape In ccTag.Range.InlineShapes.OfType(Of Microsoft.Office.Interop.Word.InlineShape).ToList
                 ils.Delete()
             Next
-            For Each t As Microsoft.Office.Interop.Word.Table In ccTag.Range.Tables
+            For Each t As Microsoft.Office.Interop.Word.Table In ccTag.Range.Tables.OfType(Of Microsoft.Office.Interop.Word.Table).ToList
                 t.Delete()
             Next
         Catch ex As Exception
@@ -218,10 +219,10 @@ Public Class ActOnTagsIn_Word
             Exit Sub
         End If
         Select Case Ac.BatchedDetailText(IsRepeatingSection).ToUpper
-            Case "TRUE"
-                ccTag.Range.Text = Chr(38725)
+            Case "TRUE", "CHECKED"
+                ccTag.Range.Text = ChrW(9746)
             Case Else
-                ccTag.Range.Text = Chr(38726)
+                ccTag.Range.Text = ChrW(9744)
         End Select
     End Sub
     Private Sub HighlightText()
@@ -289,7 +290,7 @@ Public Class ActOnTagsIn_Word
                 ccTag.LockContentControl = False
                 ccTag.Range.Select()
                 Dim app As Microsoft.Office.Interop.Word.Application = ccTag.Application
-                ccTag.Delete(False)
+                ccTag.Range.Tables(1).Delete()
                 app.Selection.PasteAsNestedTable()
             Else
                 Select Case boolRTF
@@ -335,14 +336,17 @@ Public Class ActOnTagsIn_Word
         'HACK to deal with chart.CopyPicture throwing an error if source range includes a chart's image that has been cut & paste (use CutCopyMode = False as a fix).
         ThisApplication.CutCopyMode = False
         Dim Wks As Microsoft.Office.Interop.Excel.Worksheet
+        Dim BoolCopied As Boolean = False
         For Each Wks In wbEvrinix.Worksheets
             Try
                 Wks.ChartObjects(StrChart.Trim).CopyPicture()
+                BoolCopied = True
                 Exit For
             Catch ex As Exception
 
             End Try
         Next
+        If Not BoolCopied Then Throw New Exception("Error copying image from chart: " & StrChart.Trim)
         'Paste image 
         Try
             Threading.Thread.Sleep(300)
@@ -357,14 +361,17 @@ Public Class ActOnTagsIn_Word
         'HACK to deal with shape.CopyPicture throwing an error if source range includes a shape's image that has been cut & paste (use CutCopyMode = False as a fix).
         ThisApplication.CutCopyMode = False
         Dim Wks As Microsoft.Office.Interop.Excel.Worksheet
+        Dim BoolCopied As Boolean = False
         For Each Wks In wbEvrinix.Worksheets
             Try
-                Wks.Shapes.Item(StrShape).Copy()
+                Wks.Shapes.Item(StrShape.Trim).Copy()
+                BoolCopied = True
                 Exit For
             Catch ex As Exception
 
             End Try
         Next
+        If Not BoolCopied Then Throw New Exception("Error copying image from shape: " & StrShape.Trim)
         'Paste image 
         Try
             Threading.Thread.Sleep(300)

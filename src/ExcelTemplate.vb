@@ -36,6 +36,7 @@ Public Class ExcelTemplate
             ' The workbook is closed unsaved on success and on failure.
             Workbook.Close(False)
         Catch ex As Exception
+            ThisApplication.DisplayAlerts = True
             Workbook.Close(False)
             Throw New Exception("Unable to save workbook: " + FI.FullSaveNameAttempt)
         End Try

@@ -57,8 +57,9 @@ Class win_GenerateEmails
                 Dim intTitleRow As Integer = wsEmails("eTitle").Row + 1 - cReg.Row
                 cReg = cReg.Resize(cReg.Rows.Count - intTitleRow).Offset(intTitleRow, 0)
                 lstEmails = New ObservableCollection(Of EmailItem)
+                lbEmails.ItemsSource = lstEmails
                 For Each Mail_Row As Excel.Range In cReg.Rows
-                    lbEmails.Items.Add(New EmailItem(Mail_Row.Row))
+                    lstEmails.Add(New EmailItem(Mail_Row.Row))
                 Next
                 cReg = Nothing
                 FC = New FileCatalog
@@ -110,6 +111,7 @@ Class win_GenerateEmails
             Next
         Catch ex As Exception
             AddLog("Emailing", "Error: " & ex.Message, False)
+            Throw
         Finally
             ' Only W is disposed here, because O stays alive for the Open Sent Folder button.
             If W IsNot Nothing Then W.Dispose()

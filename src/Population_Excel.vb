@@ -69,11 +69,14 @@ Module Population_Excel
     'ACTIONS
     Private Sub DeleteParentWorksheet()
         If Ac.BatchedDetailText.ToUpper = "TRUE" Or Ac.BatchedDetailText.ToUpper = "YES" Then
-            ' Alerts are turned off so Delete does not ask for confirmation.
+            ' Alerts are turned off so Delete does not ask for confirmation, and back on even if it fails.
             ThisApplication.DisplayAlerts = False
-            AddLog("Deleting worksheet", rngTag.Parent.name)
-            rngTag.Parent.Delete()
-            ThisApplication.DisplayAlerts = True
+            Try
+                AddLog("Deleting worksheet", rngTag.Parent.name)
+                rngTag.Parent.Delete()
+            Finally
+                ThisApplication.DisplayAlerts = True
+            End Try
         Else 'annotate error yes/no instructions
         End If
     End Sub
@@ -176,13 +179,16 @@ Module Population_Excel
         End Try
     End Sub
     Private Sub InsertChart(Optional IsShape As Boolean = False)
+        Dim booCopied As Boolean = False
         For Each wsTemplate As Excel.Worksheet In wbEvrinix.Worksheets
             Try
                 If IsShape Then wsTemplate.Shapes.Item(Ac.DetailText.Trim).Copy() Else wsTemplate.ChartObjects(Ac.DetailText.Trim).CopyPicture()
+                booCopied = True
                 Exit For
             Catch ex As Exception
             End Try
         Next
+        If Not booCopied Then Throw New Exception("Error copying image: " & Ac.DetailText.Trim)
 
         Try
             System.Threading.Thread.Sleep(300)

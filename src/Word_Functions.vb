@@ -106,10 +106,11 @@ Module Word_Functions
             CC.LockContentControl = False
             CC.Range.Text = Nothing
             ' Delete(False) keeps the contents, which is why the text is emptied first. Any error
-            ' here is silently ignored.
+            ' here goes on to the caller.
             CC.Delete(False)
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub

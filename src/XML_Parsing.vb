@@ -54,9 +54,9 @@ Module XML_Parsing
     Public Function GetTagNode(ByVal wbTemplate As Microsoft.Office.Interop.Excel.Workbook, ByVal ID As String, ByVal Address As String) As Microsoft.Office.Core.CustomXMLNode
 
         Dim CXMLpart As Microsoft.Office.Core.CustomXMLPart = GetEvrinixXML(wbTemplate)
-        ' Matching on name() avoids needing a prefix for the default namespace. ID and Address are
-        ' spliced into the query as they are, so they must not contain an apostrophe.
-        Return CXMLpart.SelectSingleNode("/*[name()='root']/*[name()='Tags']/*[name()='Tag' and @ID='" & ID & "' and @Address='" & Address & "']")
+        ' Matching on name() avoids needing a prefix for the default namespace. ID and Address go
+        ' into the query as concat() literals, each apostrophe as a part of its own in double quotes.
+        Return CXMLpart.SelectSingleNode("/*[name()='root']/*[name()='Tags']/*[name()='Tag' and @ID=concat('" & ID.Replace("'", "',""'"",'") & "','') and @Address=concat('" & Address.Replace("'", "',""'"",'") & "','')]")
 
     End Function
 
@@ -107,13 +107,13 @@ Module XML_Parsing
 
         Dim mgr As XmlNamespaceManager = New XmlNamespaceManager(MyXML.NameTable)
         mgr.AddNamespace("D", "Evrinix")
-        Dim xn As XmlNodeList = MyXML.SelectNodes("/D:root/D:Tags/D:Tag[D:tagid='Customer']", mgr)
+        Dim xn As XmlNodeList = MyXML.SelectNodes("/D:root/D:Tags/D:Tag[@ID='Customer']", mgr)
 
         MsgBox(xn.Count)
 
-        ' XmlNodeList is zero-based, so Item(1) is the second match. With fewer than two matches,
-        ' Item returns Nothing and the call throws.
-        Return xn.Item(1).Attributes("Address").Value()
+        ' XmlNodeList is zero-based, so Item(0) is the first match. With no match, Item returns
+        ' Nothing and the call throws.
+        Return xn.Item(0).Attributes("Address").Value()
 
     End Function
 

@@ -264,9 +264,10 @@ Public Class win_ProduceEmails
             Next
 
         Catch ex As Exception
-            ' Exceptions are handled here, so RunWorkerCompleted sees no Error for them.
+            ' Rethrown after logging, so RunWorkerCompleted shows the Error instead of "Complete!".
             BGWorker.ReportProgress(100000, New Progress("Aborted", ""))
             AddLog("Error encountered while initializing email production.", If(isDevMode, ex.Message, ""), False)
+            Throw
         Finally
             ' Word, started for a template body, is quit here; Outlook stays.
             If WApp IsNot Nothing Then WApp.Dispose() : WApp = Nothing

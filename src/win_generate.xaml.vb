@@ -471,11 +471,12 @@ Public Class win_Generate
                 ' Adds 100%, which fills the bar to its maximum of 100.
                 BGWorker.ReportProgress(100000, New Progress("Aborted", ""))
                 AddLog("Error encountered while initializing file generation.", If(isDevMode, ex.Message, ""), False)
+                Throw
             End Try
         Finally
-            WApp.Dispose()
+            If WApp IsNot Nothing Then WApp.Dispose()
         End Try
-        WApp.Dispose()
+        If WApp IsNot Nothing Then WApp.Dispose()
     End Sub
 
     ''' <summary>

@@ -19,4 +19,13 @@ Public Class XmlTagTests
         Assert.Null(ZenviNix.GetTagNode(WB, "Client", "Sheet1!A1"))
         Assert.NotNull(ZenviNix.GetTagNode(WB, "Client", "Sheet2!C3"))
     End Sub
+
+    <Fact>
+    Public Sub ATagWithApostrophesInItsIDAndAddressIsFound()
+        Dim WB As Excel.Workbook = New Excel.Application().Workbooks.Add()
+        ZenviNix.AddTagNode(WB, "Owner's Name", "'Q1 Sales'!B2")
+
+        Assert.NotNull(ZenviNix.GetTagNode(WB, "Owner's Name", "'Q1 Sales'!B2"))
+        Assert.Null(ZenviNix.GetTagNode(WB, "Owner's Name", "'Q2 Sales'!B2"))
+    End Sub
 End Class
