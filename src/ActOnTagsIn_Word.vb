@@ -291,7 +291,7 @@ Public Class ActOnTagsIn_Word
                 ccTag.Range.Select()
                 Dim app As Microsoft.Office.Interop.Word.Application = ccTag.Application
                 ccTag.Range.Tables(1).Delete()
-                app.Selection.PasteAsNestedTable()
+                ccTag.Range.PasteExcelTable(False, False, boolRTF)
             Else
                 Select Case boolRTF
                     Case False : ccTag.Range.PasteExcelTable(False, False, False)

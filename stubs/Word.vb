@@ -400,9 +400,6 @@ Namespace Global.Microsoft.Office.Interop.Word
             If Start = [End] AndAlso Start > 0 Then Start -= 1
             Text = ""
         End Sub
-        Public Sub PasteAsNestedTable()
-            PasteExcelTable(False, False, False)
-        End Sub
     End Class
 
     Public Class Find
