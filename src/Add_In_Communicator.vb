@@ -67,16 +67,20 @@ Public Class AddInUtilities
     End Sub
     ''' <summary>
     ''' Callers pass a string array: element 0 is the label and an optional element 1 an Office
-    ''' image ID. Nothing hides the button; an empty array fails on element 0.
+    ''' image ID. Nothing hides the button, and an array shows it (with no image when element 1 is
+    ''' missing); an empty array fails on element 0.
     ''' </summary>
     Private Sub ConfigureButton(ctrlButton As Microsoft.Office.Tools.Ribbon.RibbonButton, astrDetails As String())
         If astrDetails Is Nothing Then
             ctrlButton.Visible = False
         Else
+            ctrlButton.Visible = True
             ctrlButton.Label = astrDetails(0)
             If astrDetails.Length > 1 Then
                 ctrlButton.OfficeImageId = astrDetails(1)
                 ctrlButton.ShowImage = True
+            Else
+                ctrlButton.ShowImage = False
             End If
         End If
     End Sub

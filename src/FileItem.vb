@@ -183,12 +183,13 @@ Public Class FileItem
             'Prepare revision naming convention
             Dim strBaseFile As String = IO.Path.GetFileNameWithoutExtension(strFilename)
             Dim strExtension As String = Nothing
-            ' The first true case wins, so "pdf" is checked first. If nothing matches, the search
-            ' uses the base name with no extension.
+            ' The first true case wins, so "pdf" is checked first. Case is ignored and an empty
+            ' format is saved under the file name's extension, as Save does. If nothing matches,
+            ' the search uses the base name with no extension.
             Select Case True
-                Case FileFormat.Contains("pdf") : strExtension = ".pdf"
-                Case FileFormat.Contains(".doc") : strExtension = IO.Path.GetExtension(strFilename)
-                Case FileFormat.Contains(".xl") : strExtension = IO.Path.GetExtension(strFilename)
+                Case FileFormat.ToUpper.Contains("PDF") : strExtension = ".pdf"
+                Case FileFormat.ToUpper.Contains("DOC") : strExtension = IO.Path.GetExtension(strFilename)
+                Case FileFormat.ToUpper.Contains("XL"), FileFormat = "" : strExtension = IO.Path.GetExtension(strFilename)
             End Select
 
             Dim strDelimiter As String = " rev."

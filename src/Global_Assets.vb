@@ -37,7 +37,7 @@ Module Global_Assets
                 Case wsTagActions.CodeName
                     Return WS.Range("aTagID").Row + 1
                 Case Else
-                    Return WS.UsedRange.Row + WS.UsedRange.Rows.Count + 1
+                    Return WS.UsedRange.Row + WS.UsedRange.Rows.Count
             End Select
         End If
     End Function

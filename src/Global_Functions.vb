@@ -238,8 +238,15 @@ Module Global_Functions
             Dim SI As New ProcessStartInfo
             SI.FileName = strFilepath
             P = Process.Start(SI)
-            ' Waits at most 10 seconds for the started process before checking it responds.
-            P.WaitForInputIdle(10000)
+            ' A file handed to an application already running starts no process: it is open.
+            If P Is Nothing Then Return True
+            P.EnableRaisingEvents = True
+            ' Waits at most 10 seconds for the started process before checking it responds; a
+            ' process without a window is not waited for.
+            Try
+                P.WaitForInputIdle(10000)
+            Catch ex As InvalidOperationException
+            End Try
             If P.Responding Then
                 Return True
             Else
@@ -250,7 +257,7 @@ Module Global_Functions
             Return False
         End If
     End Function
-    Private Sub P_Exited(sender As Object, e As EventArgs)
+    Private Sub P_Exited(sender As Object, e As EventArgs) Handles P.Exited
         Try
             ActivateWorkbook_FromAnotherApp(wbEvrinix)
         Catch ex As Exception
@@ -296,8 +303,8 @@ Module Global_Functions
             ' The list is split on commas, so a list sourced from a range reference yields one
             ' item that never matches.
             Dim strList As String() = Split(R.Validation.Formula1, ",")
-            If strList.Contains(R.Value) Then
-                Dim intIndex As Integer = Array.IndexOf(strList, R.Value)
+            If strList.Contains(CStr(R.Value)) Then
+                Dim intIndex As Integer = Array.IndexOf(strList, CStr(R.Value))
                 ' After the last item the value wraps to the first; a value not in the list is
                 ' left unchanged.
                 R.Value = strList(IIf(intIndex <> UBound(strList), intIndex + 1, 0))

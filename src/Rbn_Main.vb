@@ -244,14 +244,12 @@ Public Class rbn_Main
         ' for account 123 with the Files sheet active.
         Dim subject As String = "[Official Support Request] " & GetAccountID & "//" & wbEvrinix.ActiveSheet.Name
 
-        ' Build the mailto URI
+        ' Build the mailto URI, encoding the subject and body so that characters such as & and #
+        ' stay in them
         Dim mailTo As String = String.Format("mailto:{0}?Subject={1}&Body={2}",
                                          String.Join(",", recipients),
-                                         subject,
-                                         body)
-
-        ' Encode the URI to handle special characters
-        mailTo = Uri.EscapeUriString(mailTo)
+                                         Uri.EscapeDataString(subject),
+                                         Uri.EscapeDataString(body))
 
         ' Open the default mail client
         Process.Start(mailTo)

@@ -28,5 +28,10 @@ Public Class StartTests
         App.COMAddIns.Item("ZenviNix").Object.CustomRibbonGroup_Hide()
         Assert.False(Ribbon.group_Custom.Visible)
         Assert.Equal("", Ribbon.CustomAddinAssemblyName)
+
+        ' Set up again: the button omitted before shows, and one now given no image shows none.
+        App.COMAddIns.Item("ZenviNix").Object.CustomRibbonGroup_Initialize("OtherAddIn", "Other", {"Run"}, {"Stop"})
+        Assert.True(Ribbon.btn_CustomBig2.Visible)
+        Assert.False(Ribbon.btn_CustomBig1.ShowImage)
     End Sub
 End Class

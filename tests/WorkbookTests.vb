@@ -35,4 +35,14 @@ Public Class WorkbookTests
         Dim Uniques = ZenviNix.strcGetUniques(WS.Range("A1:A3"), ";")
         Assert.Equal({"Letters", "Invoices", "Reports"}, Uniques.Cast(Of String).ToArray)
     End Sub
+
+    <Fact>
+    Public Sub ToggleValidationMovesANumberToTheNextListItem()
+        Dim R As Excel.Range = WB.Worksheets(1).Range("B2")
+        R.Validation.Type = Excel.XlDVType.xlValidateList
+        R.Validation.Formula1 = "1,2,3"
+        R.Value = 2
+        ZenviNix.ToggleValidation(R)
+        Assert.Equal("3", CStr(R.Value))
+    End Sub
 End Class
