@@ -90,7 +90,7 @@ Class win_GenerateEmails
             ' Each selected email adds this share of 98000 and the start adds 2000; the bar
             ' divides by 1000, so the total reaches 100. With 4 selected, each adds 24500, which
             ' is 24.5 on the bar. With none selected, the Infinity result cannot convert to
-            ' Integer, and the outer Catch logs it.
+            ' Integer, and the outer Catch logs it and passes it on.
             Dim intOneEmailIncrement As Integer = 98000 / lstEmails.ToList.FindAll(Function(E) E.Selected).Count
             Dim nmBatchIndex As Excel.Name = GetNameOrNothing(wbEvrinix, "evrinix_BatchIndex")
             For Each E As EmailItem In lstEmails
