@@ -95,8 +95,9 @@ Public Class ActionRollbackManager
         'status and clear the fall back actions.
 
         isUndoAllowed = True
-        ' Change tracking itself is left as it is. Only the header, the undo flag and the
-        ' command's enabled state are reset.
+        ' Change tracking ends with the scope, so later changes don't re-enable the toggle; the
+        ' next scope turns it on again.
+        IsChangeTrackingOn = False
         UndoHeader = String.Empty
         IsUndoEnabled = False
 

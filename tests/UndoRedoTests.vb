@@ -25,4 +25,14 @@ Public Class UndoRedoTests
         Assert.Equal({"original", "modified"}, Calls)
         Assert.True(Manager.IsChangeTrackingOn)
     End Sub
+
+    <Fact>
+    Public Sub ResetEndsTheScopeSoLaterChangesLeaveTheToggleOff()
+        Dim Manager As New ZenviNix.ActionRollbackManager
+        Manager.IsChangeTrackingOn = True
+        Manager.OnUIUpdated()
+        Manager.Reset()
+        Manager.OnUIUpdated()
+        Assert.False(Manager.ToggleUndoRedoCommand.CanExecute(Nothing))
+    End Sub
 End Class
