@@ -176,7 +176,11 @@ Public Module _WPF_Methods
             Exit Sub
         Else
             Dim previouslyAdded As UIElement = UC.Content.children(0)
-            ' Child 0 keeps the bottom margin that was added on load.
+            ' Child 0's bottom margin, raised on load to make room for the guide, goes back to 0:
+            ' the callers' content has no bottom margin of its own.
+            previouslyAdded.SetValue(FrameworkElement.MarginProperty, New Thickness(previouslyAdded.GetValue(FrameworkElement.MarginProperty).Left,
+                                                    previouslyAdded.GetValue(FrameworkElement.MarginProperty).Top,
+                                                    previouslyAdded.GetValue(FrameworkElement.MarginProperty).Right, 0))
             CType(UC.Content, Grid).Children.RemoveAt(1)
         End If
     End Sub

@@ -201,10 +201,10 @@ Module _WPF_LO_Protocol
         Select Case sender.GetType
             Case GetType(Controls.RadioButton) : formatted = DirectCast(sender, Controls.RadioButton).IsChecked
             Case GetType(Controls.CheckBox) : formatted = DirectCast(sender, Controls.CheckBox).IsChecked
-            ' Percent cells store text / 100, so "25" becomes 0.25. Text that isn't numeric makes
-            ' CDec throw, and nothing here catches it.
+            ' Percent cells store text / 100, so "25" becomes 0.25. Empty or non-numeric text is
+            ' queued as typed.
             Case GetType(Controls.TextBox) : formatted =
-                    If(LO.ListRows(indexTargetListRow).Range(, LO.ListColumns(sender.name).Index).numberformat.contains("%"),
+                    If(LO.ListRows(indexTargetListRow).Range(, LO.ListColumns(sender.name).Index).numberformat.contains("%") AndAlso IsNumeric(DirectCast(sender, Controls.TextBox).Text),
                     CDec(DirectCast(sender, Controls.TextBox).Text) / 100,
                     DirectCast(sender, Controls.TextBox).Text)
             Case GetType(TextBlock) : formatted = DirectCast(sender, TextBlock).Text
@@ -238,7 +238,7 @@ Module _WPF_LO_Protocol
             Case GetType(Controls.RadioButton) : formatted = DirectCast(sender, Controls.RadioButton).IsChecked
             Case GetType(Controls.CheckBox) : formatted = DirectCast(sender, Controls.CheckBox).IsChecked
             Case GetType(Controls.TextBox) : formatted =
-                    If(R.NumberFormat.contains("%"),
+                    If(R.NumberFormat.contains("%") AndAlso IsNumeric(DirectCast(sender, Controls.TextBox).Text),
                     CDec(DirectCast(sender, Controls.TextBox).Text) / 100,
                     DirectCast(sender, Controls.TextBox).Text)
             Case GetType(TextBlock) : formatted = DirectCast(sender, TextBlock).Text

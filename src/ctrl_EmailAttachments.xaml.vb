@@ -48,8 +48,12 @@ Partial Public Class ctrl_EmailAttachments
 
 
     Public Sub Initialize(rngRange As Excel.Range)
+        ' A write still pending goes to the cell it was made for before the control moves on.
+        If Timer_CellUpdate.Enabled Then Deploy_CellUpdate(Nothing, EventArgs.Empty)
         rngSource = rngRange
 
+        ' RemoveHandler before AddHandler keeps exactly one Tick handler over repeated calls.
+        RemoveHandler Timer_CellUpdate.Tick, AddressOf Deploy_CellUpdate
         AddHandler Timer_CellUpdate.Tick, AddressOf Deploy_CellUpdate
 
         ' Wipe List
@@ -82,7 +86,7 @@ Partial Public Class ctrl_EmailAttachments
 #End Region
 
 #Region "WPF Cell Updates"
-    Private Sub Deploy_CellUpdate()
+    Private Sub Deploy_CellUpdate(sender As Object, e As EventArgs)
 
         ' Stopping after the write makes each scheduled update fire once.
         rngSource.Value = Value_CellUpdate

@@ -100,9 +100,8 @@ Partial Public Class ctrl_FilesDropdown
         list_Files.Clear()
 
 
-        ' When the catalogue has no list, list_Files is emptied but Files keeps its previous
-        ' items.
-        If FileDB.List Is Nothing Then Exit Sub
+        ' When the catalogue has no list, Files is emptied along with list_Files.
+        If FileDB.List Is Nothing Then Files = New ObservableCollection(Of String) : Exit Sub
 
 
         ' ReBuild List.

@@ -167,7 +167,8 @@ Public Class ctrl_RangeReference
         End Get
         Set(value As Range)
             ' Refreshes only the displayed value and formula. Setting the source never writes to
-            ' the cell.
+            ' the new cell: a write still pending goes to the cell it was made for first.
+            If Timer_CellUpdate.Enabled Then Deploy_CellUpdate(Nothing, EventArgs.Empty)
             _rangeSource = value
             SetRangeSource(value)
         End Set
@@ -202,15 +203,15 @@ Public Class ctrl_RangeReference
 
     ''' <summary>
     ''' A multi-cell range (batch) always shows the placeholder instead of a value. The 255 check
-    ''' runs before IsErr, so IsErr is only called for an empty cell or a value of 255 characters or
-    ''' fewer; longer values are shown as they are.
+    ''' runs before IsError, so IsError is only called for an empty cell or a value of 255
+    ''' characters or fewer; longer values are shown as they are.
     ''' </summary>
     Private Sub SetRangeValue_FromRange(R As Range)
         Select Case R.Count
             Case Is > 1
                 RangeValue = "<Formula errors OK if batch.>"
             Case 1
-                If ((R.Value()) Is Nothing OrElse R.Value().ToString.Length <= 255) AndAlso Global_Assets.ThisApplication.WorksheetFunction.IsErr(R) Then
+                If ((R.Value()) Is Nothing OrElse R.Value().ToString.Length <= 255) AndAlso Global_Assets.ThisApplication.WorksheetFunction.IsError(R) Then
                     ''Oh, we have an error! Set the value to "OK, errors if batch" and move on with our lives.
                     RangeValue = "<Formula errors OK if batch.>"
                 Else
@@ -315,7 +316,7 @@ Public Class ctrl_RangeReference
     ''' Writes one cell per cycle, then stops the timer. RangeSource must be set before any input
     ''' can start the timer.
     ''' </summary>
-    Private Sub Deploy_CellUpdate()
+    Private Sub Deploy_CellUpdate(sender As Object, e As EventArgs)
         RangeSource.Value = Value_CellUpdate
         Timer_CellUpdate.Stop()
     End Sub

@@ -26,7 +26,7 @@ Class uc_Detail_ImageFromAsset
             Case c > 1
                 DetailValue = "<Formula errors OK if batch.>"
             Case c = 1
-                If Global_Assets.ThisApplication.WorksheetFunction.IsErr(R) Then
+                If Global_Assets.ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors OK if batch.>"
                 Else
                     DetailValue = R.Value

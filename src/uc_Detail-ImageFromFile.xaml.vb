@@ -23,7 +23,7 @@ Public Class uc_Detail_ImageFromFile
             Case Is > 1
                 DetailValue = "<Formula errors OK if batch.>"
             Case 1
-                If Not ThisApplication.WorksheetFunction.IsErr(R) Then
+                If Not ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = R.Value
                 Else
                     DetailValue = "<Formula errors OK if batch.>"

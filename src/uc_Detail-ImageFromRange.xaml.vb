@@ -24,7 +24,7 @@ Public Class uc_Detail_ImageFromRange
             Case Is > 1
                 DetailValue = "<Formula errors are OK.>"
             Case 1
-                If Not ThisApplication.WorksheetFunction.IsErr(R) Then
+                If Not ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = R.Value
                 Else
                     DetailValue = "<Formula errors are OK.>"

@@ -34,7 +34,7 @@ Public Class uc_Detail_ImageFromShape : Implements INotifyPropertyChanged
                 DetailValue = "<Formula errors OK if batch.>"
 
             Case 1
-                If ThisApplication.WorksheetFunction.IsErr(R) Then
+                If ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors OK if batch.>"
                 Else
                     DetailValue = R.Value

@@ -33,7 +33,7 @@ Public Class uc_Detail_Table : Inherits System.Windows.Controls.UserControl : Im
             Case 1
                 ' A single error cell gets the same placeholder, since its error value would not
                 ' convert to String.
-                If ThisApplication.WorksheetFunction.IsErr(R) Then
+                If ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors are OK.>"
                 Else
                     DetailValue = R.Value

@@ -27,7 +27,7 @@ Public Class uc_Detail_Text : Inherits System.Windows.Controls.UserControl : Imp
                 DetailValue = "<Formula errors OK if batch.>"
             Case 1
                 ' A lone error cell cannot convert to String either.
-                If ThisApplication.WorksheetFunction.IsErr(R) Then
+                If ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors OK if batch.>"
                 Else
                     DetailValue = R.Value

@@ -50,8 +50,8 @@ Public Class uc_Detail_WdColorIndex
             Case Is > 1
                 DetailValue = "<Formula errors OK if batch.>"
             Case 1
-                ' ISERR is true for every error value except #N/A.
-                If ThisApplication.WorksheetFunction.IsErr(R) Then
+                ' ISERROR is true for every error value, #N/A too.
+                If ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors OK if batch.>"
                 Else
                     ' The cell value is converted to text. An empty cell gives Nothing, which

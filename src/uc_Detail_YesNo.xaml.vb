@@ -45,9 +45,8 @@ Public Class uc_Detail_YesNo
                 rb_Yes.IsChecked = False
                 rb_No.IsChecked = False
             ElseIf DetailCount = 1 Then
-                ' ISERR is true for every error value except #N/A, so #N/A falls through to the
-                ' text match.
-                If ThisApplication.WorksheetFunction.IsErr(R) Then
+                ' ISERROR is true for every error value, #N/A too.
+                If ThisApplication.WorksheetFunction.IsError(R) Then
                     DetailValue = "<Formula errors OK if batch.>"
                     rb_Yes.IsChecked = False
                     rb_No.IsChecked = False

@@ -102,9 +102,14 @@ Public Class uc_EmailManagement
         ctrl_Attachments.Initialize(wsEmails.Cells(intRow, wsEmails.Range("eAttachments").Column))
 
         ' An index of -1 means no template file is selected, so the cell text is shown as a typed
-        ' body.
+        ' body. Otherwise the box is emptied with its handler detached: a box that kept the focus
+        ' would else clear the template choice and the cell.
         If ctrl_Body.cb_Files.SelectedIndex = -1 Then
             tb_Body.Text = wsEmails.Cells(intEditingRow, wsEmails.Range("eBody").Column).Text
+        Else
+            RemoveHandler tb_Body.TextChanged, AddressOf tb_Body_TextChanged
+            tb_Body.Text = String.Empty
+            AddHandler tb_Body.TextChanged, AddressOf tb_Body_TextChanged
         End If
 
         Dim ei = New EmailItem(intEditingRow)

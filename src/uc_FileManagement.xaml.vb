@@ -196,7 +196,7 @@ Public Class uc_FileManagement
         ' The FileLocation setter also refreshes the file panel and the chooser.
         FileLocation = strChosenFilePath
 
-        Dim ext As String = IO.Path.GetExtension(strChosenFilePath)
+        Dim ext As String = IO.Path.GetExtension(strChosenFilePath).ToLower
         SetSelectedActionsFromFileExtension(ext)
         SetSelectedFileFormatsFromFileExtension(ext)
         SetDisabledKeysFromFileExtension(ext)
@@ -212,11 +212,11 @@ Public Class uc_FileManagement
     End Sub
 
     Private Sub SetSelectedActionsFromFileExtension(ext As String)
-        ' The first matching case wins. Matching is by substring, so ".doc", ".docx" and ".docm"
-        ' all match "doc", and ".xls" and ".xlsx" match "xl". A file with no extension gives ""
-        ' and falls to Case Else.
+        ' The first matching case wins. Matching is by substring of the lower-case extension, so
+        ' ".docx", ".docm" and the template ".dotx" all match "do", and ".xls" and ".xlsx" match
+        ' "xl". A file with no extension gives "" and falls to Case Else.
         Select Case True
-            Case ext.Contains("doc")
+            Case ext.Contains("do")
                 ctrl_Action.SetSelectedKeys(New List(Of String) From {dicFileActionTypes.Keys(0)})
             Case ext.Contains("xl")
                 ctrl_Action.SetSelectedKeys(New List(Of String) From {dicFileActionTypes.Keys(0)})
@@ -227,7 +227,7 @@ Public Class uc_FileManagement
 
     Private Sub SetSelectedFileFormatsFromFileExtension(ext As String)
         Select Case True
-            Case ext.Contains("doc")
+            Case ext.Contains("do")
                 ctrl_FileFormats.SetSelectedKeys(New List(Of String) From {".docx"})
             Case ext.Contains("xl")
                 ctrl_FileFormats.SetSelectedKeys(New List(Of String) From {".xlsx"})
@@ -238,7 +238,7 @@ Public Class uc_FileManagement
 
     Private Sub SetDisabledKeysFromFileExtension(ext As String)
         Select Case True
-            Case ext.Contains("doc")
+            Case ext.Contains("do")
                 ctrl_FileFormats.SetDisabledKeys(New List(Of String) From {".xlsx"})
             Case ext.Contains("xl")
                 ctrl_FileFormats.SetDisabledKeys(New List(Of String) From {".docx"})
@@ -317,7 +317,7 @@ Public Class uc_FileManagement
 
         FileLocation = FI.Location
         If Not String.IsNullOrEmpty(FI.Location) Then
-            Dim ext As String = IO.Path.GetExtension(FI.Location)
+            Dim ext As String = IO.Path.GetExtension(FI.Location).ToLower
             SetDisabledKeysFromFileExtension(ext)
             ' Formats are only inferred from the extension when the formats cell has an empty
             ' formula, so an existing formats entry is not overwritten.
@@ -415,7 +415,7 @@ Public Class uc_FileManagement
     End Sub
 
     Private Sub btn_GotoDetails_Click(sender As Object, e As RoutedEventArgs) Handles btn_GotoDetails.Click
-        Grid_HorizontalSlide(grid_Slide, 0) 'slide back out to file selection
+        Grid_HorizontalSlide(grid_Slide, 0) 'slide over to the file details
 
     End Sub
 
@@ -454,7 +454,8 @@ Public Class uc_FileManagement
 
         Select Case MsgBox("Root is: " & vbCr & strRootDir & vbCr & vbCr & "Open directory?", vbYesNo + vbQuestion, "Evrinix, Root Directory")
             Case MsgBoxResult.Yes
-                Process.Start(strRootDir)
+                ' The placeholder for an invalid root is no folder to open.
+                If strLocalRoot.Contains("\") Then Process.Start(strRootDir)
         End Select
 
     End Sub

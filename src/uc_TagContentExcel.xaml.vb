@@ -172,7 +172,9 @@ Public Class uc_TagContentExcel
         ' that was active at the start.
         Do Until (C Is Nothing) OrElse (C.Address = FirstAddress.Address)
             If Not boolSelectionIsTagged(C) Then
-                C.Activate()
+                ' Select, not Activate: a cell inside the current selection would only become the
+                ' active cell, and the tagging below works on the selection.
+                C.Select()
                 Result = MsgBox("Tag this occurrence?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "Tag?")
                 If Result = MessageBoxResult.Yes Then
                     btnTagContent_Click(Nothing, Nothing)
@@ -191,6 +193,8 @@ Public Class uc_TagContentExcel
         SwitchMode(gridButtonControls, 0)
     End Sub
     Private Sub btnTagDelete_Click(sender As Object, e As RoutedEventArgs) Handles btnTagDelete.Click
+        ' With no tag selected in the list there is nothing to delete.
+        If lbTags.SelectedIndex = -1 Then Return
         Dim SelectedDocmoTag As DocmoTag = lbTags.SelectedItem
         ' Removing the Name leaves the cell contents as they were.
         SelectedDocmoTag.Name.Delete()

@@ -154,8 +154,7 @@ Public Class uc_TemplateSelection
                     I += 1
                     If I >= 100 Then
                         MsgBox("Auto-load of the Tag Management pane timed out.  You may manually load it from the ribbon.", MsgBoxStyle.Information, "Evrinix")
-                        ' The empty Catch below swallows this, so the message box is the only
-                        ' notice the user gets.
+                        ' The Catch below shows this message too, naming the template.
                         Throw New Exception("Couldn't locate file being opened.  Try opening again, or refreshing opened files list. " + vbCr + vbCr + SelectedTemplate.Title)
                     End If
                 Loop
@@ -165,6 +164,8 @@ Public Class uc_TemplateSelection
             TargetAction.Invoke()
             Pane_Control.Unload(Pane_Control.sidepanel_TemplateSelection, Nothing)
         Catch ex As Exception
+            ' The pane stays open, so the user can try again.
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Evrinix")
         Finally
             ' Runs on success, failure and early exit alike.
             Me.Dispatcher.Invoke(Sub()

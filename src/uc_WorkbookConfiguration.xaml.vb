@@ -409,15 +409,16 @@ Public Class uc_WorkbookConfiguration
         ThisApplication.ScreenUpdating = False
         Dim LogDiagnosis, EmailsDiagnosis, ActionsDiagnosis, FilesDiagnosis As Byte
         ' Each sheet has its own diagnosis, as IsHealthy leaves it unchanged for a healthy sheet.
-        ' Only 3 (neither registered nor detected) triggers a build. A sheet at 2 is left as it is.
+        ' Both 2 (registered, not detected) and 3 (neither) trigger a build, as the manual panel
+        ' offers Create for both; the build registers the new sheet.
         Config_Sheet_Mgmt.IsHealthy("Log", LogDiagnosis)
-        If LogDiagnosis = 3 Then BuildLogSheet()
+        If LogDiagnosis >= 2 Then BuildLogSheet()
         Config_Sheet_Mgmt.IsHealthy("Emails", EmailsDiagnosis)
-        If EmailsDiagnosis = 3 Then BuildEmailsSheet()
+        If EmailsDiagnosis >= 2 Then BuildEmailsSheet()
         Config_Sheet_Mgmt.IsHealthy("Actions", ActionsDiagnosis)
-        If ActionsDiagnosis = 3 Then BuildTagActionsSheet()
+        If ActionsDiagnosis >= 2 Then BuildTagActionsSheet()
         Config_Sheet_Mgmt.IsHealthy("Files", FilesDiagnosis)
-        If FilesDiagnosis = 3 Then BuildFilesSheet()
+        If FilesDiagnosis >= 2 Then BuildFilesSheet()
 
         ' The lookup runs after every build and before wsFiles is activated, so it sees the sheets
         ' just added.

@@ -153,24 +153,26 @@ Public Class win_FileMgmt : Implements INotifyPropertyChanged
     End Sub
 
     Private Sub btnFindFile_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnFindFile.Click
-        Dim objDialog As New System.Windows.Forms.OpenFileDialog()
-        objDialog.InitialDirectory = GetLocalPath(wbEvrinix.Path)
-        objDialog.ShowDialog()
-        ' Cancelling the dialog leaves FileName empty.
-        If objDialog.FileName = "" Then Exit Sub
-        ' Clearing the selection raises SelectionChanged, which returns at the index check and so
-        ' keeps the file chosen from disk.
-        lbDocuments.SelectedIndex = -1
-        ChooseFile(objDialog.FileName)
+        Using objDialog As New System.Windows.Forms.OpenFileDialog()
+            objDialog.InitialDirectory = GetLocalPath(wbEvrinix.Path)
+            objDialog.ShowDialog()
+            ' Cancelling the dialog leaves FileName empty.
+            If objDialog.FileName = "" Then Exit Sub
+            ' Clearing the selection raises SelectionChanged, which returns at the index check and
+            ' so keeps the file chosen from disk.
+            lbDocuments.SelectedIndex = -1
+            ChooseFile(objDialog.FileName)
+        End Using
     End Sub
     Private Sub ChooseFile(strChosenFilePath As String)
         ' Called only by control (mouse) selection events
         FileLocation = strChosenFilePath
 
         Select Case True
-            ' Contains is case-sensitive, so an extension such as ".DOCX" falls through to Case
-            ' Else. The "doc" test runs before the "xl" test.
-            Case (Path.GetExtension(strChosenFilePath).Contains("doc"))
+            ' The lower-case extension is tested, so ".DOCX" and the templates ".dotx" (an unsaved
+            ' document's attached template) and ".xltx" match too. The "do" test runs before the
+            ' "xl" test.
+            Case (Path.GetExtension(strChosenFilePath).ToLower.Contains("do"))
                 ' Index 0 is "Template" and index 1 is "Static", in the dictionary's insertion
                 ' order.
                 cb_Action.SelectedIndex = 0
@@ -179,7 +181,7 @@ Public Class win_FileMgmt : Implements INotifyPropertyChanged
                 cbFileFormatXlsx.IsChecked = False
                 cbFileFormatXlsx.IsEnabled = False
                 cbFileFormatPdf.IsEnabled = True
-            Case (Path.GetExtension(strChosenFilePath).Contains("xl"))
+            Case (Path.GetExtension(strChosenFilePath).ToLower.Contains("xl"))
                 cb_Action.SelectedIndex = 0
                 cbFileFormatDocx.IsChecked = False
                 cbFileFormatDocx.IsEnabled = False

@@ -88,7 +88,8 @@ Partial Public Class win_TagActionMgmt
 #Region "Tag/Content Related Code"
     Property lstOpenDocuments As New ObjectModel.ObservableCollection(Of String)
     Private Sub TargetActiveDocument()
-        If IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
+        ' WApp stays Nothing until focus first arrives from outside (WindowRegainedFocus).
+        If IsNothing(WApp) OrElse IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
         If Not WApp.ActiveDocument Is Nothing AndAlso Not WApp.ActiveDocument.Name = cb_TargetDocument.Text Then
             Try
                 ' Throwing here jumps to the Catch, so an empty list is refilled before a document
@@ -101,7 +102,7 @@ Partial Public Class win_TagActionMgmt
         End If
     End Sub
     Private Sub UpdateListOfDocuments()
-        If IsNothing(WApp.App) Then Exit Sub
+        If IsNothing(WApp) OrElse IsNothing(WApp.App) Then Exit Sub
         ' The handler is detached while the list is cleared and refilled, so rebuilding it does
         ' not count as a user choosing a document.
         RemoveHandler cb_TargetDocument.SelectionChanged, AddressOf cb_TargetDocument_SelectionChanged
@@ -192,7 +193,7 @@ Partial Public Class win_TagActionMgmt
         Next
     End Sub
     Private Sub TagContent()
-        If IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
+        If IsNothing(WApp) OrElse IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
         ' Does nothing when the selection is already inside a content control, so tags are never
         ' created inside other tags.
         If WApp.App.Selection.Information(WdInformation.wdInContentControl) Then Exit Sub
@@ -228,13 +229,15 @@ Partial Public Class win_TagActionMgmt
             wsTagActions.Cells(intTargetRow, wsTagActions.Range("aDetail").Column).value = tbDetail.Text
             wsTagActions.Cells(intTargetRow, wsTagActions.Range("aActionType").Column).value = cb_Action.Text
             ThisApplication.ScreenUpdating = True
-            lstActions.Add(New Action(intTargetRow))
+            ' An updated row is already listed, so the list is read again instead of growing.
+            If intEditingRow = 0 Then lstActions.Add(New Action(intTargetRow)) Else UpdateListOfActions()
             wsTagActions.Rows(intTargetRow).select()
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "Cannot Proceed")
         End Try
     End Sub
     Private Sub TagSimilarContent()
+        If IsNothing(WApp) OrElse IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
         Dim strContent As String = WApp.App.Selection.Text.Trim
         Dim mbResponse As MessageBoxResult = MessageBoxResult.None
         For Each quillRange As Word.Range In WApp.ActiveDocument.StoryRanges
@@ -251,7 +254,12 @@ SearchIterator:
                     If Not quillRange.Information(WdInformation.wdInContentControl) Then
                         quillRange.Select()
                         WApp.App.Activate()
-                        If mbResponse = MessageBoxResult.None Then mbResponse = MsgBox("Tag other occurrences of " & strContent & " in this document?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Tag Other Occurrences?")
+                        If mbResponse = MessageBoxResult.None Then
+                            mbResponse = MsgBox("Tag other occurrences of " & strContent & " in this document?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Tag Other Occurrences?")
+                            ' No to the first question ends the search before any occurrence
+                            ' is offered.
+                            If mbResponse = MessageBoxResult.No Then Exit Sub
+                        End If
                         mbResponse = MsgBox("Tag this occurrence?", MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, "Tag?")
                         If mbResponse = MessageBoxResult.Yes Then
                             TagContent()
