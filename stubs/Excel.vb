@@ -1101,10 +1101,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function CountIf(Arg1 As Range, Arg2 As Object) As Double
             Return Filled(Arg1).Count(Function(C) String.Equals(Range.Display(C.Value), Range.Display(Arg2), StringComparison.OrdinalIgnoreCase))
         End Function
-        Public Function IsErr(Arg1 As Object) As Boolean
-            Dim V = If(TypeOf Arg1 Is Range, CType(Arg1, Range).Item(1).Value, Arg1)
-            Return Reference.IsError(V) AndAlso CInt(V) <> Reference.ErrNA
-        End Function
         Public Function IsError(Arg1 As Object) As Boolean
             Return Reference.IsError(If(TypeOf Arg1 Is Range, CType(Arg1, Range).Item(1).Value, Arg1))
         End Function
