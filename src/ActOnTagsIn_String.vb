@@ -6,9 +6,9 @@ Module ActOnTagsIn_String
 
         ' Split yields one more part than there are delimiters, so this compares the counts of ">"
         ' and "<". For "a<b>c" both give 2. The order of the brackets is not checked.
-        Dim TagPairs As Integer = S.Split(">").Count
-        Dim BrokenPairs As Integer = S.Split("<").Count
-        If TagPairs <> BrokenPairs Then Throw New Exception("Invalid use of Tag angle brackets in string: " & vbCr & S)
+        Dim ClosingBracketParts As Integer = S.Split(">").Count
+        Dim OpeningBracketParts As Integer = S.Split("<").Count
+        If ClosingBracketParts <> OpeningBracketParts Then Throw New Exception("Invalid use of Tag angle brackets in string: " & vbCr & S)
 
         S = S.Replace("<root>", GetLocalPath(wbEvrinix.Path))
 

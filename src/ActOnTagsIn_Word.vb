@@ -155,7 +155,7 @@ Public Class ActOnTagsIn_Word
         If StrText Is Nothing Then Exit Sub
         If StrText.Length = 0 Then Exit Sub
         ' Create a string representing the text and formatting found in Richtext format
-        Dim TxtBoxXamlString As String
+        Dim RtfText As String
 
         Try
             ' Convert the xaml to a string by writing the string into a XamlFormat
@@ -181,10 +181,10 @@ Public Class ActOnTagsIn_Word
             RtfxamlMemstream.Seek(0, SeekOrigin.Begin)
 
             ' create a new streamreader and read the memory stream into it
-            Dim XamlReader As StreamReader = New StreamReader(RtfxamlMemstream)
+            Dim RtfReader As StreamReader = New StreamReader(RtfxamlMemstream)
 
             ' xaml is the textstring we will save as a temp RTF file 
-            TxtBoxXamlString = XamlReader.ReadToEnd
+            RtfText = RtfReader.ReadToEnd
         Catch ex As Exception
             Throw New Exception("Error parsing RichText markup: " & ex.Message)
         End Try
@@ -193,7 +193,7 @@ Public Class ActOnTagsIn_Word
         Try
             Dim PathTempRTF As String = Global_Functions.strWBExcelRootDir() & Path.DirectorySeparatorChar & "RTF_temp.rtf"
             Dim wRTFtemp As New StreamWriter(PathTempRTF)
-            wRTFtemp.Write(TxtBoxXamlString)
+            wRTFtemp.Write(RtfText)
             wRTFtemp.Flush()
             wRTFtemp.Close()
 

@@ -9,8 +9,8 @@ Public Class ActionCatalog
         List = New List(Of Action)
         If c_Rows Is Nothing Then Exit Sub
 
-        For Each ColAbove_Row As Excel.Range In c_Rows.Rows
-            Dim c_CurrentTagType As Excel.Range = ThisApplication.Intersect(wsTagActions.Range("aActionType").EntireColumn, ColAbove_Row)
+        For Each CatalogRow As Excel.Range In c_Rows.Rows
+            Dim c_CurrentTagType As Excel.Range = ThisApplication.Intersect(wsTagActions.Range("aActionType").EntireColumn, CatalogRow)
 
             If boolTextTagsOnly Then
                 ' Rows with no type cell are kept; only a type other than "Text" skips the row.
@@ -20,9 +20,9 @@ Public Class ActionCatalog
             End If
 
 
-            List.Add(New Action(ThisApplication.Intersect(wsTagActions.Range("aTagID").EntireColumn, ColAbove_Row).Text,
-                                ThisApplication.Intersect(wsTagActions.Range("aActionType").EntireColumn, ColAbove_Row).Text,
-                                ThisApplication.Intersect(wsTagActions.Range("aDetail").EntireColumn, ColAbove_Row)))
+            List.Add(New Action(ThisApplication.Intersect(wsTagActions.Range("aTagID").EntireColumn, CatalogRow).Text,
+                                ThisApplication.Intersect(wsTagActions.Range("aActionType").EntireColumn, CatalogRow).Text,
+                                ThisApplication.Intersect(wsTagActions.Range("aDetail").EntireColumn, CatalogRow)))
         Next
 
     End Sub

@@ -107,11 +107,11 @@ Public Class FileItem
             Dim intRunCount As Integer = 1
 
             'Stop and return zero if tags are not balanced.
-            Dim arrShortBrackets = ltgFileString.Split(">")
-            Dim arrLongBrackets = ltgFileString.Split("<")
+            Dim arrClosingBracketParts = ltgFileString.Split(">")
+            Dim arrOpeningBracketParts = ltgFileString.Split("<")
             ' Compares only the counts of ">" and "<", not their order. For example, "<a>x<b"
             ' splits into 2 and 3 pieces, so the result is 0.
-            If arrShortBrackets.Count <> arrLongBrackets.Count Then Return 0
+            If arrClosingBracketParts.Count <> arrOpeningBracketParts.Count Then Return 0
 
             'Otherwise, find the number of tags that are Details.  Access each tag using regex
             ltgFileString = ltgFileString.Replace("<root>", "")

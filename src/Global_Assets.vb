@@ -1,4 +1,3 @@
-Imports D3 = ZenviNix.Document_Property_Controls
 Imports Microsoft.Office.Interop.Excel
 Module Global_Assets
     Public Const FormulaErrorIfBatch As String = "<Formula errors OK if batch.>"

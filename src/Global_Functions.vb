@@ -95,13 +95,13 @@ Module Global_Functions
             strToken = Regex.Replace(strToken, "(?<!\[)@", "")
             ' Evaluated on wsTagActions, so unqualified references resolve there, not on
             ' rngDetail's sheet.
-            Dim objSubTotal As Object = wsTagActions.Evaluate(strToken)
-            Select Case Microsoft.VisualBasic.TypeName(objSubTotal)
+            Dim objEvaluated As Object = wsTagActions.Evaluate(strToken)
+            Select Case Microsoft.VisualBasic.TypeName(objEvaluated)
                 Case "Range"
-                    intGetDetailBatchCount = objSubTotal.count
+                    intGetDetailBatchCount = objEvaluated.count
                 ' Length counts every element of a 2-D array; a 3x2 result gives 6.
                 Case "Object(,)", "Object()"
-                    intGetDetailBatchCount = objSubTotal.length
+                    intGetDetailBatchCount = objEvaluated.length
                 Case Else 'a scalar can't be recounted, so it counts as one
                     intGetDetailBatchCount = 1
             End Select
@@ -119,11 +119,11 @@ Module Global_Functions
             Dim strToken As String = rngDetail.Formula.ToString.TrimStart("=")
             'remove volatile wildcards as they can screw up simple parsing attempts
             strToken = Regex.Replace(strToken, "(?<!\[)@", "")
-            Dim objSubTotal As Object = wsTagActions.Evaluate(strToken)
+            Dim objEvaluated As Object = wsTagActions.Evaluate(strToken)
 
-            Select Case Microsoft.VisualBasic.TypeName(objSubTotal)
+            Select Case Microsoft.VisualBasic.TypeName(objEvaluated)
                 Case "Range"
-                    rngGetFromDetail = objSubTotal
+                    rngGetFromDetail = objEvaluated
                 Case "Object(,)", "Object()"
                     ' AndAlso keeps the Value2 comparison to cells already in error. The code is
                     ' the one the log text reports as #SPILL!.

@@ -62,27 +62,27 @@ Public Module _WPF_Methods
         ' The grid needs at least two columns. Width.Value is a pixel count only for an absolute
         ' width.
         Dim C2w As Double = G.ColumnDefinitions(1).Width.Value
-        Dim C1Width As Double = Math.Min(Math.Abs(G.Margin.Left), Math.Abs(G.Margin.Right))
+        Dim baseMargin As Double = Math.Min(Math.Abs(G.Margin.Left), Math.Abs(G.Margin.Right))
         ' True converts to -1, so only the aligned side gets minus half of ActualWidth plus that
-        ' column. For example, width 300, column 100, Left-aligned and C1Width 0 give Left -200
+        ' column. For example, width 300, column 100, Left-aligned and baseMargin 0 give Left -200
         ' and Right 0.
-        Dim dblAnimation As New Media.Animation.ThicknessAnimation(
-                New Thickness(((G.ActualWidth + C2w) / 2) * (G.HorizontalAlignment = HorizontalAlignment.Left) + C1Width,
+        Dim marginAnimation As New Media.Animation.ThicknessAnimation(
+                New Thickness(((G.ActualWidth + C2w) / 2) * (G.HorizontalAlignment = HorizontalAlignment.Left) + baseMargin,
                 G.Margin.Top,
-                ((G.ActualWidth + C2w) / 2) * (G.HorizontalAlignment = HorizontalAlignment.Right) + C1Width,
+                ((G.ActualWidth + C2w) / 2) * (G.HorizontalAlignment = HorizontalAlignment.Right) + baseMargin,
                 G.Margin.Bottom), New Duration(TimeSpan.FromSeconds(0.6)))
         ' With Stop, Margin returns to its base value when the animation ends. Completed flips the
         ' alignment at that moment.
-        dblAnimation.FillBehavior = Media.Animation.FillBehavior.Stop
-        Media.Animation.Storyboard.SetTarget(dblAnimation, G)
-        Media.Animation.Storyboard.SetTargetProperty(dblAnimation, New PropertyPath(FrameworkElement.MarginProperty))
-        dblAnimation.DecelerationRatio = 0.6
-        dblAnimation.AccelerationRatio = 0.2
+        marginAnimation.FillBehavior = Media.Animation.FillBehavior.Stop
+        Media.Animation.Storyboard.SetTarget(marginAnimation, G)
+        Media.Animation.Storyboard.SetTargetProperty(marginAnimation, New PropertyPath(FrameworkElement.MarginProperty))
+        marginAnimation.DecelerationRatio = 0.6
+        marginAnimation.AccelerationRatio = 0.2
 
         Dim S As New Media.Animation.Storyboard()
         S.FillBehavior = Media.Animation.FillBehavior.Stop
-        S.Children.Add(dblAnimation)
-        AddHandler dblAnimation.Completed, Sub()
+        S.Children.Add(marginAnimation)
+        AddHandler marginAnimation.Completed, Sub()
                                                G.HorizontalAlignment = If(G.HorizontalAlignment = HorizontalAlignment.Left, HorizontalAlignment.Right, HorizontalAlignment.Left)
                                                S = Nothing
                                            End Sub
@@ -175,12 +175,12 @@ Public Module _WPF_Methods
         If IsDynamicGuideLoaded(UC) = False Then
             Exit Sub
         Else
-            Dim previouslyAdded As UIElement = UC.Content.children(0)
+            Dim ExistingObject As UIElement = UC.Content.children(0)
             ' Child 0's bottom margin, raised on load to make room for the guide, goes back to 0:
             ' the callers' content has no bottom margin of its own.
-            previouslyAdded.SetValue(FrameworkElement.MarginProperty, New Thickness(previouslyAdded.GetValue(FrameworkElement.MarginProperty).Left,
-                                                    previouslyAdded.GetValue(FrameworkElement.MarginProperty).Top,
-                                                    previouslyAdded.GetValue(FrameworkElement.MarginProperty).Right, 0))
+            ExistingObject.SetValue(FrameworkElement.MarginProperty, New Thickness(ExistingObject.GetValue(FrameworkElement.MarginProperty).Left,
+                                                    ExistingObject.GetValue(FrameworkElement.MarginProperty).Top,
+                                                    ExistingObject.GetValue(FrameworkElement.MarginProperty).Right, 0))
             CType(UC.Content, Grid).Children.RemoveAt(1)
         End If
     End Sub

@@ -154,7 +154,7 @@ Public Class rbn_Main
         If (IsHealthy("Log", 4) AndAlso IsHealthy("Emails", 4)) And IsHealthy("Actions", 4) Then
             ' This is a local variable, so unlike the other two handlers the window is not kept in
             ' the winGen field.
-            Dim winGen = New win_ProduceEmails(False, False)
+            Dim winProduceEmails = New win_ProduceEmails(False, False)
         End If
     End Sub
 
@@ -203,8 +203,8 @@ Public Class rbn_Main
         ' enabled.
         SetPropertyValue("Settings", "Is Evrinix Workbook", "True")
         SetGroupVisibilities(wbEvrinix)
-        Dim ws = DirectCast(sidepanel_WorkbookConfiguration.ElementHost1.Child, uc_WorkbookConfiguration)
-        ws.AutomatedWorkbookConfiguration()
+        Dim ucWorkbookConfiguration = DirectCast(sidepanel_WorkbookConfiguration.ElementHost1.Child, uc_WorkbookConfiguration)
+        ucWorkbookConfiguration.AutomatedWorkbookConfiguration()
         Pane_Control.Load(sidepanel_UserGuide)
         CallAttentionTo(DirectCast(sidepanel_UserGuide.ElementHost1.Child, uc_UserGuide).ex_Walkthrough, Nothing, Nothing, 2, 10000)
     End Sub
@@ -292,12 +292,12 @@ Public Class rbn_Main
     ''' The Support launcher is the only way back to the admin group once it is hidden, and
     ''' SetGroupVisibilities makes that launcher visible only in dev mode.
     ''' </summary>
-    Private Sub group_EvrinixSupport_DialogLauncherClick(sender As Object, e As RibbonControlEventArgs) Handles group_Support.DialogLauncherClick
+    Private Sub group_Support_DialogLauncherClick(sender As Object, e As RibbonControlEventArgs) Handles group_Support.DialogLauncherClick
         ' To re-unhide the admin group, go to the EvrinixSupport group and click on the dialoglauncher 
         group_EvrinixAdmin.Visible = True
     End Sub
 
-    Private Sub Gallery1_Click(sender As Object, e As RibbonControlEventArgs) Handles gallery_APIs.Click
+    Private Sub gallery_APIs_Click(sender As Object, e As RibbonControlEventArgs) Handles gallery_APIs.Click
         Debug.Print(DirectCast(sender, RibbonGallery).SelectedItem.Label)
     End Sub
 

@@ -399,7 +399,7 @@ Public Class uc_FileManagement
         OnUIUpdated()
     End Sub
 
-    Private Sub cb_TargetDocument_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cb_OpenedFiles.SelectionChanged
+    Private Sub cb_OpenedFiles_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cb_OpenedFiles.SelectionChanged
 
 
         If cb_OpenedFiles.SelectedIndex >= 0 Then
@@ -423,13 +423,13 @@ Public Class uc_FileManagement
         With ThisApplication
             ' This counts non-empty cells in the three rows directly below the first cell of
             ' fTitle.
-            Dim intTitleEntries_SurroundingEditingRow As Integer = .WorksheetFunction.CountA(wsFiles.Range("fTitle").Offset(1, 0).Resize(3))
-            Dim blank_rowEntries = Global_Assets.ThisApplication.WorksheetFunction.CountA(wsFiles.Rows(intEditingRow).EntireRow)
+            Dim intTitleEntries_FirstThreeRows As Integer = .WorksheetFunction.CountA(wsFiles.Range("fTitle").Offset(1, 0).Resize(3))
+            Dim intEditingRowEntries = Global_Assets.ThisApplication.WorksheetFunction.CountA(wsFiles.Rows(intEditingRow).EntireRow)
             ' The guide shows when the edited row has at least two filled cells or any of those
             ' title cells is filled. With more than one title the text says "a template",
             ' otherwise "the template".
-            If blank_rowEntries >= 2 Or intTitleEntries_SurroundingEditingRow >= 1 Then
-                DynamicGuide_Load(Me, "Perfect!", "Now, let's Tag " & If(intTitleEntries_SurroundingEditingRow > 1, "a", "the") & " template.  Click Tags inside the Evrinix ribbon at the top.", Nothing, "/ZenviNix;component/Resources/Ribbon Config - Tags.png", Nothing, New uc_DynamicGuide.DynamicButton("Open Tags Dialog", AddressOf Globals.Ribbons.rbn_Main.StartTagging), Nothing, Nothing, Nothing)
+            If intEditingRowEntries >= 2 Or intTitleEntries_FirstThreeRows >= 1 Then
+                DynamicGuide_Load(Me, "Perfect!", "Now, let's Tag " & If(intTitleEntries_FirstThreeRows > 1, "a", "the") & " template.  Click Tags inside the Evrinix ribbon at the top.", Nothing, "/ZenviNix;component/Resources/Ribbon Config - Tags.png", Nothing, New uc_DynamicGuide.DynamicButton("Open Tags Dialog", AddressOf Globals.Ribbons.rbn_Main.StartTagging), Nothing, Nothing, Nothing)
 
             Else
                 DynamicGuide_Unload(Me)
@@ -475,7 +475,7 @@ Public Class uc_FileManagement
         End If
     End Sub
 
-    Private Sub cb_TargetDocument_DropDownOpened(sender As Object, e As EventArgs) Handles cb_OpenedFiles.DropDownOpened
+    Private Sub cb_OpenedFiles_DropDownOpened(sender As Object, e As EventArgs) Handles cb_OpenedFiles.DropDownOpened
         ' The list is only refreshed while nothing is selected.
         If cb_OpenedFiles.SelectedIndex = -1 Then
             'total refresh of list of opened files by creating a new object and reading the open objects

@@ -232,23 +232,23 @@ Public Class uc_TagContentExcel
         End If
         ' In VB, CInt(True) is -1. The side the grid is aligned to gets a margin of -(ActualWidth
         ' - 20) and the other side 0. With a width of 320 that is -300.
-        Dim AminateLeft = New Media.Animation.ThicknessAnimation With {
+        Dim SlideAnimation = New Media.Animation.ThicknessAnimation With {
             .To = New Thickness((ActualWidth - 20) * CInt(G.HorizontalAlignment = HorizontalAlignment.Left), 0, (ActualWidth - 20) * CInt(G.HorizontalAlignment = HorizontalAlignment.Right), 0)
         }
-        AminateLeft.Duration = TimeSpan.FromSeconds(0.6)
-        Media.Animation.Storyboard.SetTarget(AminateLeft, G)
-        Media.Animation.Storyboard.SetTargetProperty(AminateLeft, New PropertyPath(FrameworkElement.MarginProperty))
-        AminateLeft.DecelerationRatio = 0.6
-        AminateLeft.AccelerationRatio = 0.2
+        SlideAnimation.Duration = TimeSpan.FromSeconds(0.6)
+        Media.Animation.Storyboard.SetTarget(SlideAnimation, G)
+        Media.Animation.Storyboard.SetTargetProperty(SlideAnimation, New PropertyPath(FrameworkElement.MarginProperty))
+        SlideAnimation.DecelerationRatio = 0.6
+        SlideAnimation.AccelerationRatio = 0.2
         ' Resetting the margin and flipping the alignment leaves the grid at rest on the other
         ' side, so the next call slides it back.
-        AddHandler AminateLeft.Completed, Sub()
+        AddHandler SlideAnimation.Completed, Sub()
                                               G.Margin = New Thickness(0)
                                               G.HorizontalAlignment = IIf(G.HorizontalAlignment = HorizontalAlignment.Left, HorizontalAlignment.Right, HorizontalAlignment.Left)
                                           End Sub
 
         Dim StoryBoard As New Media.Animation.Storyboard
-        StoryBoard.Children.Add(AminateLeft) : StoryBoard.Begin()
+        StoryBoard.Children.Add(SlideAnimation) : StoryBoard.Begin()
     End Sub
 
     Private Sub btn_SwapToLists_Click(sender As Object, e As RoutedEventArgs) Handles btn_SwapToLists.Click

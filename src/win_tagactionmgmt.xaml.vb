@@ -172,8 +172,8 @@ Partial Public Class win_TagActionMgmt
         CheckCompatibility(WApp.App.ActiveDocument)
 
         lstTags.Clear()
-        For Each quillRange As Word.Range In WApp.ActiveDocument.StoryRanges
-            For Each bcc As Word.ContentControl In quillRange.ContentControls
+        For Each storyRange As Word.Range In WApp.ActiveDocument.StoryRanges
+            For Each bcc As Word.ContentControl In storyRange.ContentControls
                 ' Content controls with neither a Title nor a Tag are not listed.
                 If bcc.Title Is Nothing AndAlso bcc.Tag Is Nothing Then Continue For
                 lstTags.Add(bcc)
@@ -240,8 +240,8 @@ Partial Public Class win_TagActionMgmt
         If IsNothing(WApp) OrElse IsNothing(WApp.App) OrElse IsNothing(WApp.ActiveDocument) Then Exit Sub
         Dim strContent As String = WApp.App.Selection.Text.Trim
         Dim mbResponse As MessageBoxResult = MessageBoxResult.None
-        For Each quillRange As Word.Range In WApp.ActiveDocument.StoryRanges
-            With quillRange.Find
+        For Each storyRange As Word.Range In WApp.ActiveDocument.StoryRanges
+            With storyRange.Find
                 ' Matches are case-insensitive and must be whole words, so "Name" will not match
                 ' inside "Names".
                 .MatchWholeWord = True
@@ -251,8 +251,8 @@ Partial Public Class win_TagActionMgmt
 SearchIterator:
                 While .Execute()
                     ' Occurrences that are already inside a tag are skipped.
-                    If Not quillRange.Information(WdInformation.wdInContentControl) Then
-                        quillRange.Select()
+                    If Not storyRange.Information(WdInformation.wdInContentControl) Then
+                        storyRange.Select()
                         WApp.App.Activate()
                         If mbResponse = MessageBoxResult.None Then
                             mbResponse = MsgBox("Tag other occurrences of " & strContent & " in this document?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Tag Other Occurrences?")
@@ -265,7 +265,7 @@ SearchIterator:
                             TagContent()
                             ' Collapsing past the new tag and restarting the loop makes the next
                             ' Execute search from after this occurrence.
-                            quillRange.Collapse(WdCollapseDirection.wdCollapseEnd)
+                            storyRange.Collapse(WdCollapseDirection.wdCollapseEnd)
                             GoTo SearchIterator
                         ElseIf mbResponse = MessageBoxResult.Cancel Then
                             ' Cancel ends the whole search, including any remaining stories.
