@@ -141,8 +141,8 @@ Public Class ActionRollbackManager
         IsChangeTrackingOn = False
 
         ' Both delegates must be set before the command can run; Nothing fails when invoked.
-        Dim UndoAction As WorkbookMethod = CType(RestoreModifiedStateAction, WorkbookMethod)
-        Dim RedoAction As WorkbookMethod = CType(RestoreOriginalStateAction, WorkbookMethod)
+        Dim UndoAction As WorkbookMethod = RestoreModifiedStateAction
+        Dim RedoAction As WorkbookMethod = RestoreOriginalStateAction
 
         ' After Reset or a tracked change the flag is True. The first toggle flips it to False and
         ' runs RestoreOriginalStateAction, offering Redo. The next toggle runs

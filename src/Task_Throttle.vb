@@ -29,9 +29,8 @@ Public Class Task_Throttle
     ''' <param name="D">Give the security clearance required to enact the action</param>
     ''' <param name="A">Provide a sub() to invoke</param>
     Public Shared Sub QueueAction(Delay As Integer, D As Windows.Threading.Dispatcher, A As System.Action)
-        Dim T1 As Task = Task.Delay(Delay)
         ' Each call schedules its own invocation, and repeated calls are not merged.
-        T1.ContinueWith(Sub() D.InvokeAsync(A))
+        Task.Delay(Delay).ContinueWith(Sub() D.InvokeAsync(A))
     End Sub
 
     ''' <summary>Local Throttles are sub-routine specific (use for starting or stoping critical ops based on lingering states)</summary>
@@ -49,8 +48,7 @@ Public Class Task_Throttle
             End If
         Else
             A.Invoke
-            Dim NewTask As Task = Task.Delay(Cooldown)
-            LocalThrottles.Add(Jurisdiction, NewTask)
+            LocalThrottles.Add(Jurisdiction, Task.Delay(Cooldown))
         End If
     End Sub
 End Class

@@ -69,7 +69,7 @@ Public Class WordApp
     Public Function Open(strPath As String) As Word.Document
         ' Opens read-only, with no conversion prompt and no encoding dialog, not added to recent
         ' files, using Open and Repair. The window is visible only when isDevMode is true.
-        Return Me.App.Documents.Open(strPath, False, True, False, , , False, , , , , IIf(isDevMode, True, False), True, , True)
+        Return Me.App.Documents.Open(strPath, False, True, False, , , False, , , , , isDevMode, True, , True)
     End Function
 
     Public Sub CheckAccessibility()

@@ -39,7 +39,7 @@ Module _WPF_LO_Protocol
         Dim TargetedListRow As Excel.ListRow = Nothing
         ' First throws when no row matches or when there is no ID column. The empty Catch leaves
         ' TargetedListRow Nothing, which disables the controls and shows placeholders.
-        Try : TargetedListRow = LO.ListRows.Cast(Of Excel.ListRow)().Select(Function(X) DirectCast(X, Excel.ListRow)).Where(Function(X) X.Range(, LO.ListColumns("ID").Index).value = ID).First : Catch ex As Exception : End Try
+        Try : TargetedListRow = LO.ListRows.Cast(Of Excel.ListRow)().Where(Function(X) X.Range(, LO.ListColumns("ID").Index).value = ID).First : Catch ex As Exception : End Try
 
         '' UPDATE WPF
         For Each LC As Excel.ListColumn In LO.ListColumns

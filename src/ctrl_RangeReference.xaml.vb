@@ -476,9 +476,8 @@ Public Class ctrl_RangeReference
             opfd.RestoreDirectory = True
             If opfd.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 ' The focus is on this button, so the browsed path is written as a typed one is.
-                Dim strPicPath As String = opfd.FileName
                 ''Update Value/Formula...
-                SetRangeValue_FromUser(strPicPath)
+                SetRangeValue_FromUser(opfd.FileName)
                 RangeFormula = Nothing
             End If
         End Using

@@ -151,11 +151,8 @@ Public Class uc_FileManagement
     Private Sub ConfigureRollbackManager()
         ActionRollbackManager = New ActionRollbackManager
         ' Set the workbook method functions...
-        Dim restoreModified As WorkbookMethod = AddressOf RestoreModifiedState
-        ActionRollbackManager.RestoreModifiedStateAction = restoreModified
-        Dim restoreOriginal As WorkbookMethod = AddressOf RestoreOriginalState
-
-        ActionRollbackManager.RestoreOriginalStateAction = restoreOriginal
+        ActionRollbackManager.RestoreModifiedStateAction = AddressOf RestoreModifiedState
+        ActionRollbackManager.RestoreOriginalStateAction = AddressOf RestoreOriginalState
 
     End Sub
 

@@ -184,8 +184,7 @@ Public Class win_Generate
             'No File attachments are selected. See if a Template is present that is not part of any family. If it is the only one present, choose it automatically.
             Dim lstTemplate = FC.List.Where(Function(x) x.FClass = "Template").ToList
             If lstTemplate.Count = 1 Then
-                Dim FILTemplate As FileItem = lstTemplate.First
-                FILTemplate.Selected = True
+                lstTemplate.First.Selected = True
             End If
         End If
     End Sub
