@@ -109,12 +109,12 @@ Module Population_Excel
             ' The retry only happens when the text holds a line break. Any other failure is
             ' rethrown with the original message appended.
             If s.Count(Function(C As Char) C = Environment.NewLine Or C = vbCrLf Or C = vbCr Or C = vbLf) > 0 Then
-                ' Order matters: CRLF is replaced first so each pair becomes one Chr(11).
+                ' Order matters: CRLF is replaced first so each pair becomes one vbVerticalTab.
                 ' Replacing LF or CR first would leave two.
-                s = Replace(s, vbCrLf, Chr(11))
-                s = Replace(s, vbLf, Chr(11))
-                s = Replace(s, vbCr, Chr(11))
-                s = Replace(s, Environment.NewLine, Chr(11))
+                s = Replace(s, vbCrLf, vbVerticalTab)
+                s = Replace(s, vbLf, vbVerticalTab)
+                s = Replace(s, vbCr, vbVerticalTab)
+                s = Replace(s, Environment.NewLine, vbVerticalTab)
                 rngTag.Value = Trim(s)
             Else
                 Throw New Exception("General error populating Text Action with multi-line Detail:" & ex.Message)

@@ -68,7 +68,7 @@ Public Class WordTemplate
     Public Sub CheckCompatibility()
         'Purpose:   Check Document Compatibility
 
-        If Doc.CompatibilityMode < 15 Then
+        If Doc.CompatibilityMode < WdCompatibilityMode.wdWord2013 Then
             Dim ans As MsgBoxResult
             ans = MsgBox(Prompt:=Chr(34) & Doc.Name & Chr(34) & " is using an old file format and cannot function correctly with Docmo." & vbCr & vbCr & "Convert to today's format?", Buttons:=MsgBoxStyle.Question + MsgBoxStyle.YesNo, Title:="Legacy Format")
             If ans = MsgBoxResult.Yes Then

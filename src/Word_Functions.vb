@@ -62,7 +62,7 @@ Module Word_Functions
 
         ' Compatibility modes below 15 are formats older than Word 2013. The document is converted
         ' in place only if the user answers Yes; No leaves it unchanged.
-        If WD.CompatibilityMode < 15 Then
+        If WD.CompatibilityMode < Word.WdCompatibilityMode.wdWord2013 Then
             Dim Result = MsgBox("""" & WD.Name & """" & " is using an old file format and cannot function correctly with Evrinix." & ControlChars.Cr & ControlChars.Cr & "Convert to today's format?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Legacy Format")
 
             If Result = MsgBoxResult.Yes Then WD.Convert()

@@ -164,7 +164,7 @@ Public Class uc_TagContentExcel
         C = wbTemplate.Application.Cells.Find(What:=StrSearchCriteria,
                                                Lookat:=XlLookAt.xlWhole,
                                                LookIn:=XlFindLookIn.xlValues,
-                                               SearchOrder:=1,
+                                               SearchOrder:=XlSearchOrder.xlByRows,
                                                SearchDirection:=XlSearchDirection.xlNext,
                                                After:=wbTemplate.Application.ActiveCell)
 

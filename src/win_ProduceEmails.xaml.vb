@@ -57,9 +57,9 @@ Public Class win_ProduceEmails
             'Set up catalogs
             EC = New EmailItem_Catalog
             ' Exit Sub here means the dialog is never shown.
-            If EC.Range Is Nothing Then MsgBox("No Emails found!", 64, "Evrinix") : Exit Sub
+            If EC.Range Is Nothing Then MsgBox("No Emails found!", MsgBoxStyle.Information, "Evrinix") : Exit Sub
             FC = New FileCatalog()
-            If FC.Range Is Nothing Then MsgBox("No Files found!", 64, "Evrinix") : Exit Sub
+            If FC.Range Is Nothing Then MsgBox("No Files found!", MsgBoxStyle.Information, "Evrinix") : Exit Sub
 
             'Fill Controls
             lbEmailFamilies.ItemsSource = strcGetUniques(ThisApplication.Intersect(wsEmails.Range("eFamily").EntireColumn, EC.Range.EntireRow), ";")
@@ -73,7 +73,7 @@ Public Class win_ProduceEmails
             ' The constructor blocks here until the dialog closes.
             Me.ShowDialog()
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Cannot proceed.")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Cannot proceed.")
             Me.Close()
         End Try
     End Sub

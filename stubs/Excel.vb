@@ -1237,4 +1237,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Enum XlSearchDirection
         xlNext = 1
     End Enum
+    Public Enum XlSearchOrder
+        xlByRows = 1
+    End Enum
 End Namespace

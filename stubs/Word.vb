@@ -694,4 +694,7 @@ Namespace Global.Microsoft.Office.Interop.Word
         wdSelectionNormal = 2
         wdSelectionInlineShape = 7
     End Enum
+    Public Enum WdCompatibilityMode
+        wdWord2013 = 15
+    End Enum
 End Namespace
