@@ -72,7 +72,7 @@ Public Class uc_Detail_Table : Inherits System.Windows.Controls.UserControl : Im
     End Sub
     Private Sub SetDetailFormula_FromInput(ByVal input As Range)
 
-        '09-18-09: BUG1002 FIX: Allow for the below to be table-listobject-refs.
+        'Allow for the below to be table-listobject-refs.
         Try
             ' Range.Name throws when the range has no defined name, which drops to the address
             ' form.
@@ -110,7 +110,7 @@ Public Class uc_Detail_Table : Inherits System.Windows.Controls.UserControl : Im
         ' Add any initialization after the InitializeComponent() call.
         Me.DataContext = Me
 
-        '09-18-09: BUG1002 FIX: Get datasource for combobox: All workbook ListObjects/Tables.
+        'Get datasource for combobox: All workbook ListObjects/Tables.
         For Each ws As Worksheet In wbEvrinix.Worksheets
             For Each lo As ListObject In ws.ListObjects
                 list_Tables.Add(lo.Name)
