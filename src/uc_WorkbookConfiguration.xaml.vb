@@ -407,18 +407,12 @@ Public Class uc_WorkbookConfiguration
         ' Turned off while sheets are built and formatted, and turned back on before the guide is
         ' shown.
         ThisApplication.ScreenUpdating = False
-        Dim LogDiagnosis, EmailsDiagnosis, ActionsDiagnosis, FilesDiagnosis As Byte
-        ' Each sheet has its own diagnosis, as IsHealthy leaves it unchanged for a healthy sheet.
-        ' Both 2 (registered, not detected) and 3 (neither) trigger a build, as the manual panel
-        ' offers Create for both; the build registers the new sheet.
-        Config_Sheet_Mgmt.IsHealthy("Log", LogDiagnosis)
-        If LogDiagnosis >= 2 Then BuildLogSheet()
-        Config_Sheet_Mgmt.IsHealthy("Emails", EmailsDiagnosis)
-        If EmailsDiagnosis >= 2 Then BuildEmailsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Actions", ActionsDiagnosis)
-        If ActionsDiagnosis >= 2 Then BuildTagActionsSheet()
-        Config_Sheet_Mgmt.IsHealthy("Files", FilesDiagnosis)
-        If FilesDiagnosis >= 2 Then BuildFilesSheet()
+        ' A sheet that isn't healthy, 2 (registered, not detected) or 3 (neither), is built, as the
+        ' manual panel offers Create for both; the build registers the new sheet.
+        If Not Config_Sheet_Mgmt.IsHealthy("Log") Then BuildLogSheet()
+        If Not Config_Sheet_Mgmt.IsHealthy("Emails") Then BuildEmailsSheet()
+        If Not Config_Sheet_Mgmt.IsHealthy("Actions") Then BuildTagActionsSheet()
+        If Not Config_Sheet_Mgmt.IsHealthy("Files") Then BuildFilesSheet()
 
         ' The lookup runs after every build and before wsFiles is activated, so it sees the sheets
         ' just added.
